@@ -462,13 +462,13 @@ Public Class Main
             Dim thisRow As DataRow = foundFilesTable.Rows(foundResultsGrid.CurrentRowIndex)
             Dim recordNumber As Integer = thisRow.Item("RecordNumber")
             Dim myOpenSaveDialogBox As New OpenSaveDialogBox()
-            ' The dialog's result picks the action. OK opens the document from a temp copy (option
-            ' 1), Cancel saves it where the user chooses (option 2), and any other result does
-            ' nothing.
+            ' The dialog's result picks the action. Yes (Open) opens the document from a temp copy
+            ' (option 1), No (Save) saves it where the user chooses (option 2), and any other
+            ' result, Cancel among them, does nothing.
             Dim userResponse As MsgBoxResult = myOpenSaveDialogBox.ShowDialog()
-            If userResponse = MsgBoxResult.Ok Then
+            If userResponse = MsgBoxResult.Yes Then
                 retrieveDocument(recordNumber, 1)
-            ElseIf userResponse = MsgBoxResult.Cancel Then
+            ElseIf userResponse = MsgBoxResult.No Then
                 retrieveDocument(recordNumber, 2)
             Else
                 Return

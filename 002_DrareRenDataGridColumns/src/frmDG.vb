@@ -458,9 +458,10 @@ Public Class frmDG
     End Sub
 
     Private Function getImg(ByVal Pict As String) As Image
-        ' The string is turned into bytes with the system default encoding and read as an image. A
-        ' new Image is made on every call.
-        Dim eUniCode As System.Text.Encoding = System.Text.Encoding.Default
+        ' The string was built with Chr(), which maps codes through the ANSI code page, so it is
+        ' turned back into bytes through that code page (as Encoding.Default is on Windows) and
+        ' read as an image. A new Image is made on every call.
+        Dim eUniCode As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
         Dim bytImg(Pict.Length - 1) As Byte
         bytImg = eUniCode.GetBytes(Pict.ToCharArray)
 
