@@ -644,7 +644,7 @@ Public Class Main
         Dim Upload As Object = 1
         ' The server is the FileStore named instance on this machine, taken from
         ' SystemInformation.ComputerName.
-        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
+        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
         ' 0 lets the command wait with no time limit, as Connect Timeout=0 does for opening the
         ' connection.
         sql.CommandTimeout = 0
@@ -699,7 +699,7 @@ Public Class Main
         Dim dr As SqlClient.SqlDataReader
         Try
             Retrieve.Cursor = Cursors.WaitCursor
-            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
+            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
             conn.Open()
             sql.CommandTimeout = 0
             sql.Connection = conn
@@ -789,7 +789,7 @@ Public Class Main
                     Dim sql As New SqlClient.SqlCommand
                     Dim dr As SqlClient.SqlDataReader
                     Try
-                        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_PASSWORD;server=" & ComputerName & "\FileStore"
+                        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
                         conn.Open()
                         sql.Connection = conn
                         sql.CommandType = CommandType.StoredProcedure
@@ -871,7 +871,7 @@ Public Class Main
         Dim dr As SqlClient.SqlDataReader
         Try
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_PASSWORD;server=" & ComputerName & "\FileStore"
+            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
             conn.Open()
             sql.Connection = conn
             sql.CommandType = CommandType.StoredProcedure
@@ -930,7 +930,7 @@ Public Class Main
         Dim dr As SqlClient.SqlDataReader
         Try
             Retrieve.Cursor = Cursors.WaitCursor
-            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_PASSWORD;server=" & ComputerName & "\FileStore"
+            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
             conn.Open()
             sql.CommandTimeout = 0
             sql.Connection = conn
