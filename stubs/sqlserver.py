@@ -280,15 +280,15 @@ class Session:
         if first == "SET":
             yield Result()
             return
+        uses_master = self.db is None or re.search(r"\bmaster\.", sql, re.I)
         if re.match(r"CREATE\s+TABLE", sql, re.I):
             sql = create_table_sql(sql)
         else:
             sql = to_sqlite(sql)
-        yield self.run_sqlite(sql, params)
+        yield self.run_sqlite(sql, params, uses_master)
 
-    def run_sqlite(self, sql, params):
-        uses_master = self.database == "master" or re.search(r"\bmaster\.", sql, re.I)
-        db = self.master_db() if self.db is None or uses_master else self.db
+    def run_sqlite(self, sql, params, uses_master):
+        db = self.master_db() if uses_master else self.db
         names = set(n.lower() for n in re.findall(r":(\w+)", sql))
         values = {n: sqlite_value(v) for n, v in params.items() if n in names}
         sql = re.sub(r":(\w+)", lambda m: ":" + m.group(1).lower(), sql)
