@@ -41,8 +41,13 @@ def tsql_collate(a, b):
     return (a > b) - (a < b)
 
 
+def datetime_text(value):
+    """How a datetime is stored: the form parse_datetime reads back."""
+    return value.strftime("%Y-%m-%d %H:%M:%S.%f")[:23]
+
+
 def now_text():
-    return datetime.datetime.now().strftime("%Y-%m-%d %H:%M:%S.%f")[:23]
+    return datetime_text(datetime.datetime.now())
 
 
 def charindex(find, text, start=1):
@@ -228,7 +233,7 @@ class Session:
     # -- databases
     def use(self, name):
         if name.lower() == "master":
-            self.database, self.db = "master", None
+            self.switch("master", None)
             return
         db_name, path = self.server.database_path(name)
         if path is None:
@@ -240,7 +245,12 @@ class Session:
             db.close()
             raise SqlError(916, "The server principal \"%s\" is not able to access the database "
                            "\"%s\" under the current security context." % (self.user, db_name), 14)
-        self.database, self.db = db_name, db
+        self.switch(db_name, db)
+
+    def switch(self, name, db):
+        if self.db is not None:
+            self.db.close()
+        self.database, self.db = name, db
 
     def master_db(self):
         """master's catalog views, made from master.json for each statement."""
@@ -396,7 +406,7 @@ def sqlite_value(value):
     if isinstance(value, bool):
         return int(value)
     if isinstance(value, datetime.datetime):
-        return value.strftime("%Y-%m-%d %H:%M:%S.%f")[:23]
+        return datetime_text(value)
     return value
 
 
@@ -682,32 +692,32 @@ class TdsHandler(socketserver.BaseRequestHandler):
     def skip_headers(data):
         return data[struct.unpack_from("<I", data, 0)[0]:] if len(data) >= 4 else data
 
-    def run(self, batch, final_token, params=None, proc=False):
-        """Runs SQL and sends its results; an error ends the batch with an error token."""
+    def run(self, results, final_token, proc=False):
+        """Sends the results of a batch or call (a generator of Result, run here); an error ends
+        it with an error token."""
         out = b""
         old_db = self.session.database
+        statement_done = DONEINPROC if proc else DONE
         try:
             with LOCK:
-                for result in (batch() if callable(batch) else self.session.execute(batch, params)):
+                for result in results:
                     if result.columns is not None:
-                        out += result_set(result)
-                        out += done(DONEINPROC if proc else DONE, DONE_MORE, len(result.rows))
+                        out += result_set(result) + done(statement_done, DONE_MORE, len(result.rows))
                     else:
-                        out += done(DONEINPROC if proc else DONE, DONE_MORE, result.count)
+                        out += done(statement_done, DONE_MORE, result.count)
             if self.session.database != old_db:
                 out += env_change(1, b_varchar(self.session.database), b_varchar(old_db))
             if proc:
                 out += struct.pack("<Bi", 0x79, 0)
             out += done(final_token, 0)
-        except SqlError as err:
+        except Exception as err:
+            if not isinstance(err, SqlError):  # a fault of this stand-in reaches the client as an error
+                err = SqlError(50000, "%s: %s" % (type(err).__name__, err))
             out += error_token(err, self.server_state.name) + done(final_token, DONE_ERROR)
-        except Exception as err:  # a fault of this stand-in reaches the client as an error
-            out += error_token(SqlError(50000, "%s: %s" % (type(err).__name__, err)),
-                               self.server_state.name) + done(final_token, DONE_ERROR)
         self.send_message(out)
 
     def batch(self, data):
-        self.run(self.skip_headers(data).decode("utf-16-le"), DONE)
+        self.run(self.session.execute(self.skip_headers(data).decode("utf-16-le")), DONE)
 
     def rpc(self, data):
         r = Reader(self.skip_headers(data))
@@ -729,9 +739,9 @@ class TdsHandler(socketserver.BaseRequestHandler):
             return
         if (name or "").lower() == "sp_executesql":
             stmt = positional[0] if positional else params.pop("stmt", "")
-            self.run(lambda: self.session.execute(stmt, params), DONEPROC, proc=True)
+            self.run(self.session.execute(stmt, params), DONEPROC, proc=True)
         else:
-            self.run(lambda: self.session.call(name, positional, params), DONEPROC, proc=True)
+            self.run(self.session.call(name, positional, params), DONEPROC, proc=True)
 
 
 class UdpBrowser(socketserver.BaseRequestHandler):
