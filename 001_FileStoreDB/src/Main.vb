@@ -136,10 +136,9 @@ Public Class Main
                         ButtonUpload.Enabled = False
                         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                         For i As Integer = 0 To .FileNames.Length - 1
-                            ' Keeps the text after the last backslash. Example: "C:\Docs\a b.txt"
-                            ' has its last "\" at position 8 of 15, so Right takes 7 characters,
-                            ' "a b.txt".
-                            shortFileName = Microsoft.VisualBasic.Right(.FileNames(i), Len(.FileNames(i)) - InStrRev(.FileNames(i), "\"))
+                            ' Keeps the text after the last path separator of this machine.
+                            ' Example: "C:\Docs\a b.txt" gives "a b.txt".
+                            shortFileName = System.IO.Path.GetFileName(.FileNames(i))
                             myRow = selectedFilesTable.NewRow()
                             myRow(0) = .FileNames(i)
                             myRow(1) = shortFileName
@@ -617,6 +616,8 @@ Public Class Main
         RemoveFilesButton.Enabled = True
         ButtonUpload.Enabled = True
         Upload.Cursor = Cursors.Arrow
+        ' The rows' Status was set on the upload thread, where the grid isn't redrawn.
+        resultsGrid.Refresh()
     End Sub
 
     Public Shared Sub deleteSourceFile(ByVal FullName As String)
@@ -1106,6 +1107,8 @@ Public Class Main
         ''' Upload runs on a new thread, so the form stays responsive while files are sent.
         ''' </summary>
         Public Sub threadStarter()
+            ' A Cancel of an earlier upload must not stop this one.
+            StopUploadRequested = False
             Dim myThread As Threading.Thread = New System.Threading.Thread(AddressOf Upload)
             ' The counter only names the thread, e.g. "Thread3" for the third upload started.
             threadCount = threadCount + 1
@@ -1159,8 +1162,9 @@ Public Class Main
                     ' finishes first.
                     If StopUploadRequested = True Then Exit For
                 Next r
-                progress.Close()
-                progress.Dispose()
+                ' The progress window is closed on the form's thread too; its Closed handler
+                ' disposes it.
+                MainForm.Invoke(New System.Windows.Forms.MethodInvoker(AddressOf progress.Close))
                 MainForm.Invoke(MainForm.enableDelegate)
                 GC.Collect()
                 If failureFlag = 1 Then

@@ -44,24 +44,101 @@ Public Class DocumentTests
         Return FileStoreDB.Main.foundFilesTable.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Name"))).ToList()
     End Function
 
-    <Fact>
-    Public Sub UploadStoresTheSelectedFiles()
-        Dim contents()() As Byte = {New Byte() {1, 2, 3, 0, 255}, Enumerable.Range(0, 20000).Select(Function(i) CByte(i Mod 251)).ToArray()}
-        For i As Integer = 0 To 1
-            Dim file As String = Path.Combine(Path.GetTempPath(), tag & "upload" & i & ".bin")
+    ''' <summary>
+    ''' Lists a Ready row for each file, as Select Files does.
+    ''' </summary>
+    Private Sub AddRows(ByVal contents()() As Byte, ByVal name As String)
+        FileStoreDB.Main.selectedFilesTable.Clear()
+        For i As Integer = 0 To contents.Length - 1
+            Dim file As String = Path.Combine(Path.GetTempPath(), tag & name & i & ".bin")
             IO.File.WriteAllBytes(file, contents(i))
             Dim row As DataRow = FileStoreDB.Main.selectedFilesTable.NewRow()
             row("FullName") = file : row("Name") = Path.GetFileName(file) : row("KeyWords") = "upload"
             row("deleteCheckBox") = "" : row("Status") = "Ready"
             FileStoreDB.Main.selectedFilesTable.Rows.Add(row)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Clicks Upload Files (and, if asked, the progress window's Cancel at once), then waits
+    ''' until the upload has ended and closed its progress window.
+    ''' </summary>
+    Private Function UploadAll(Optional ByVal cancel As Boolean = False) As FileStoreDB.ProgressBarWindow
         CallPrivate(form, "ButtonUpload_Click", Nothing, EventArgs.Empty)
-        DialogAnswerer.WaitFor(Function() FileStoreDB.Main.selectedFilesTable.Rows.Cast(Of DataRow)().All(Function(r) CStr(r("Status")) <> "Ready"))
+        Dim progress As FileStoreDB.ProgressBarWindow = Application.OpenForms.OfType(Of FileStoreDB.ProgressBarWindow)().Single()
+        If cancel Then Find(Of Button)(progress, "CancelUploadButton").PerformClick()
+        Dim upload As Button = Find(Of Button)(form, "ButtonUpload")
+        DialogAnswerer.WaitFor(Function() FileStoreDB.Main.selectedFilesTable.Rows(0)("Status").ToString <> "Ready" AndAlso upload.Enabled AndAlso Not progress.Visible)
+        Return progress
+    End Function
+
+    ''' <summary>
+    ''' The upload closes its progress window and the grid shows each row's new Status without
+    ''' a further repaint: the Status cell on screen is the same before and after one.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadStoresTheSelectedFilesAndClosesItsProgressWindow()
+        Dim contents()() As Byte = {New Byte() {1, 2, 3, 0, 255}, Enumerable.Range(0, 20000).Select(Function(i) CByte(i Mod 251)).ToArray()}
+        AddRows(contents, "upload")
+        Assert.False(UploadAll().Visible)
+        Dim grid As DataGrid = Find(Of DataGrid)(form, "resultsGrid")
+        Dim status As Rectangle = Rectangle.Intersect(Screen.PrimaryScreen.Bounds, grid.RectangleToScreen(grid.GetCellBounds(1, grid.TableStyles(0).GridColumnStyles.IndexOf(grid.TableStyles(0).GridColumnStyles("Status")))))
+        Dim shown() As Byte = ScreenShot(status)
+        grid.Refresh()
+        Assert.Equal(ScreenShot(status), shown)
         Assert.Empty(answerer.Messages)
         For i As Integer = 0 To 1
             Assert.Equal("Success!", FileStoreDB.Main.selectedFilesTable.Rows(i)("Status"))
             Assert.Equal(contents(i), StandIn.Scalar("SELECT Document FROM Documents WHERE DocumentName = @p0", tag & "upload" & i & ".bin"))
         Next
+    End Sub
+
+    Private Shared Function ScreenShot(ByVal area As Rectangle) As Byte()
+        Using shot As New Bitmap(area.Width, area.Height), g As Graphics = Graphics.FromImage(shot), png As New MemoryStream()
+            g.CopyFromScreen(area.Location, Point.Empty, area.Size)
+            shot.Save(png, Imaging.ImageFormat.Png)
+            Return png.ToArray()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Cancel stops the upload it belongs to after the file being sent, and no later one.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelledUploadDoesNotStopTheNext()
+        AddRows(New Byte()() {New Byte() {1}, New Byte() {2}}, "cancelled")
+        UploadAll(cancel:=True)
+        Assert.Equal("Ready", FileStoreDB.Main.selectedFilesTable.Rows(1)("Status"))
+        AddRows(New Byte()() {New Byte() {3}, New Byte() {4}}, "next")
+        UploadAll()
+        Assert.Empty(answerer.Messages)
+        For i As Integer = 0 To 1
+            Assert.Equal("Success!", FileStoreDB.Main.selectedFilesTable.Rows(i)("Status"))
+            Assert.NotNull(StandIn.Scalar("SELECT RecordNumber FROM Documents WHERE DocumentName = @p0", tag & "next" & i & ".bin"))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Select Files names each row after the file alone, whatever the path's separator, and
+    ''' makes its keywords from that name.
+    ''' </summary>
+    <Fact>
+    Public Sub SelectFilesListsTheFilesOwnNameAndKeywords()
+        Dim file As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), tag)).FullName, "alpha-report.txt")
+        IO.File.WriteAllText(file, "alpha")
+        FileStoreDB.Main.selectedFilesTable.Clear()
+        answerer.Answer = Function(dialog As Form)
+                              Dim open As Button = dialog.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
+                              If open Is Nothing OrElse TypeOf dialog Is FileStoreDB.OpenSaveDialogBox Then Return False
+                              dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = file
+                              open.PerformClick()
+                              Return True
+                          End Function
+        CallPrivate(form, "ButtonSelect_Click", Nothing, EventArgs.Empty)
+        Dim row As DataRow = FileStoreDB.Main.selectedFilesTable.Rows.Cast(Of DataRow)().Single()
+        Assert.Equal(file, row("FullName"))
+        Assert.Equal("alpha-report.txt", row("Name"))
+        Assert.Equal("alpha-report txt", row("KeyWords"))
     End Sub
 
     <Fact>
