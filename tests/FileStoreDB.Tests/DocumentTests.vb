@@ -82,7 +82,7 @@ Public Class DocumentTests
         AddRows(contents, "upload")
         Assert.False(UploadAll().Visible)
         Dim grid As DataGrid = Find(Of DataGrid)(form, "resultsGrid")
-        Dim status As Rectangle = Rectangle.Intersect(Screen.PrimaryScreen.Bounds, grid.RectangleToScreen(grid.GetCellBounds(1, grid.TableStyles(0).GridColumnStyles.IndexOf(grid.TableStyles(0).GridColumnStyles("Status")))))
+        Dim status As Rectangle = Rectangle.Intersect(Screen.PrimaryScreen.Bounds, grid.RectangleToScreen(grid.GetCellBounds(1, GridColumnTests.StyleIndex(grid, "Status"))))
         Dim shown() As Byte = ScreenShot(status)
         grid.Refresh()
         Assert.Equal(ScreenShot(status), shown)
@@ -129,7 +129,7 @@ Public Class DocumentTests
         FileStoreDB.Main.selectedFilesTable.Clear()
         answerer.Answer = Function(dialog As Form)
                               Dim open As Button = dialog.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Open")
-                              If open Is Nothing OrElse TypeOf dialog Is FileStoreDB.OpenSaveDialogBox Then Return False
+                              If open Is Nothing Then Return False
                               dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.Text = "").Text = file
                               open.PerformClick()
                               Return True

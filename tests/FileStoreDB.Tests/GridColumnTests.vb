@@ -30,7 +30,7 @@ Public Class GridColumnTests
         form.Dispose()
     End Sub
 
-    Private Function StyleIndex(ByVal mappingName As String) As Integer
+    Friend Shared Function StyleIndex(ByVal grid As DataGrid, ByVal mappingName As String) As Integer
         Return grid.TableStyles(0).GridColumnStyles.IndexOf(grid.TableStyles(0).GridColumnStyles(mappingName))
     End Function
 
@@ -48,17 +48,17 @@ Public Class GridColumnTests
 
     <Fact>
     Public Sub RemoveButtonRemovesThatRow()
-        ClickCell(1, StyleIndex(" "))
+        ClickCell(1, StyleIndex(grid, " "))
         Assert.Equal(1, FileStoreDB.Main.selectedFilesTable.Rows.Count)
         Assert.Equal("a.txt", FileStoreDB.Main.selectedFilesTable.Rows(0)("Name"))
     End Sub
 
     <Fact>
     Public Sub DeleteOriginalClickTogglesTrue()
-        ClickCell(0, StyleIndex("deleteCheckBox"))
+        ClickCell(0, StyleIndex(grid, "deleteCheckBox"))
         Assert.Equal("True", FileStoreDB.Main.selectedFilesTable.Rows(0)("deleteCheckBox").ToString)
         Assert.NotEqual("True", FileStoreDB.Main.selectedFilesTable.Rows(1)("deleteCheckBox").ToString)
-        ClickCell(0, StyleIndex("deleteCheckBox"))
+        ClickCell(0, StyleIndex(grid, "deleteCheckBox"))
         Assert.NotEqual("True", FileStoreDB.Main.selectedFilesTable.Rows(0)("deleteCheckBox").ToString)
     End Sub
 
