@@ -448,8 +448,9 @@ Public Class Main
     Private Sub XPButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles XPButtonColumn.Click
         Try
             ' The row was added and never accepted, so Delete removes it from Rows entirely and
-            ' the upload loop never meets it.
-            selectedFilesTable.Rows(resultsGrid.CurrentRowIndex).Delete()
+            ' the upload loop never meets it. The grid's current row is the one clicked, in the
+            ' grid's own order, which a click on a column header changes.
+            CType(resultsGrid.BindingContext(ds, "selectedFilesTable").Current, DataRowView).Row.Delete()
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
         Finally
@@ -458,7 +459,8 @@ Public Class Main
 
     Private Sub OpenButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles OpenButtonColumn.Click
         Try
-            Dim thisRow As DataRow = foundFilesTable.Rows(foundResultsGrid.CurrentRowIndex)
+            ' The row clicked, in the grid's own order (a sort by a column header changes it).
+            Dim thisRow As DataRow = CType(foundResultsGrid.BindingContext(ds, "foundFilesTable").Current, DataRowView).Row
             Dim recordNumber As Integer = thisRow.Item("RecordNumber")
             Dim myOpenSaveDialogBox As New OpenSaveDialogBox()
             ' The dialog's result picks the action. Yes (Open) opens the document from a temp copy
@@ -600,7 +602,8 @@ Public Class Main
     Private enableDelegate As System.Windows.Forms.MethodInvoker = New System.Windows.Forms.MethodInvoker(AddressOf enableAfterUpload)
 
     ''' <summary>
-    ''' This blocks list changes and a second upload while the worker reads selectedFilesTable.
+    ''' This blocks list changes and a second upload while the worker reads selectedFilesTable:
+    ''' the grid (its Remove buttons and cells) and the Upload Files menu too.
     ''' </summary>
     Private Sub disableBeforeUpload()
         Upload.Cursor = Cursors.WaitCursor
@@ -608,6 +611,8 @@ Public Class Main
         RemoveFilesButton.Enabled = False
         ButtonUpload.Enabled = False
         toolBar1.Enabled = False
+        resultsGrid.Enabled = False
+        MenuItem2.Enabled = False
     End Sub
 
     Private Sub enableAfterUpload()
@@ -615,8 +620,10 @@ Public Class Main
         selectFilesButton.Enabled = True
         RemoveFilesButton.Enabled = True
         ButtonUpload.Enabled = True
+        resultsGrid.Enabled = True
+        MenuItem2.Enabled = True
         Upload.Cursor = Cursors.Arrow
-        ' The rows' Status was set on the upload thread, where the grid isn't redrawn.
+        ' The grid is redrawn with the rows' final Status.
         resultsGrid.Refresh()
     End Sub
 
@@ -636,7 +643,7 @@ Public Class Main
     ''' Shared, so it works only from its arguments and shared fields and can be called from the
     ''' upload thread.
     ''' </summary>
-    Public Shared Function insertDocument(ByVal DocumentLocation As String, ByVal DocumentName As String, ByVal Keys As String, ByRef progress As ProgressBarWindow) As Object
+    Public Shared Function insertDocument(ByVal DocumentLocation As String, ByVal DocumentName As String, ByVal Keys As String, ByVal progress As ProgressBarWindow) As Object
         Dim conn As New SqlClient.SqlConnection
         Dim sql As New SqlClient.SqlCommand
         Dim fs As System.IO.FileStream
@@ -644,18 +651,18 @@ Public Class Main
         ' the caller gets a result instead of an exception.
         Dim Upload As Object = 1
         ' The server is the FileStore named instance on this machine, taken from
-        ' SystemInformation.ComputerName.
-        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
-        ' 0 lets the command wait with no time limit, as Connect Timeout=0 does for opening the
-        ' connection.
+        ' SystemInformation.ComputerName. Opening the connection waits the default 15 seconds.
+        conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
+        ' 0 lets the command wait with no time limit.
         sql.CommandTimeout = 0
-        progress.reset()
+        ' The progress window is changed on its own thread: this runs on the upload thread.
+        progress.OnWindowThread(AddressOf progress.reset)
         Try
             fs = New IO.FileStream(DocumentLocation, IO.FileMode.Open, IO.FileAccess.Read)
             ' The array is sized to the whole file, so the file is held in memory in one piece.
             ' Example: a 1,024-byte file gives upper bound 1023, and a zero-byte file gives bound
             ' -1, an empty array. A file over Integer.MaxValue bytes overflows CInt, which lands
-            ' in the Catch and returns 0.
+            ' in the Catch and returns 0; Finally closes the file.
             Dim FileData(CInt(fs.Length) - 1) As Byte
             fs.Read(FileData, 0, FileData.Length)
             fs.Close()
@@ -679,12 +686,13 @@ Public Class Main
             sql.Parameters.Clear()
         Catch ex As Exception
             ' TopMost is cleared so the error box isn't hidden behind the progress window.
-            progress.StopTimer()
-            progress.TopMost = False
+            progress.OnWindowThread(AddressOf progress.StopTimer)
+            progress.OnWindowThread(Sub() progress.TopMost = False)
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
             Upload = 0
         Finally
-            progress.StopTimer()
+            If fs IsNot Nothing Then fs.Close()
+            progress.OnWindowThread(AddressOf progress.StopTimer)
             If conn.State = ConnectionState.Open Then
                 conn.Close()
                 conn.Dispose()
@@ -700,7 +708,7 @@ Public Class Main
         Dim dr As SqlClient.SqlDataReader
         Try
             Retrieve.Cursor = Cursors.WaitCursor
-            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore;Connect Timeout=0"
+            conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
             conn.Open()
             sql.CommandTimeout = 0
             sql.Connection = conn
@@ -910,14 +918,15 @@ Public Class Main
     Private Sub deleteButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles deleteButtonColumn.Click
         Try
             Dim rowIsDeleted As Integer = 0
-            Dim thisRow As DataRow = foundFilesTable.Rows(foundResultsGrid.CurrentRowIndex)
+            ' The row clicked, in the grid's own order (a sort by a column header changes it).
+            Dim thisRow As DataRow = CType(foundResultsGrid.BindingContext(ds, "foundFilesTable").Current, DataRowView).Row
             Dim recordNumber As Integer = thisRow.Item("RecordNumber")
             If MessageBox.Show("Deleting this file will delete it from the Database. Continue?", "FileStoreDB", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 rowIsDeleted = deleteDocument(recordNumber)
             End If
             ' The grid row is removed only when the user confirmed and deleteDocument returned 1,
             ' which it does unless an exception was raised.
-            If rowIsDeleted = 1 Then foundFilesTable.Rows(foundResultsGrid.CurrentRowIndex).Delete()
+            If rowIsDeleted = 1 Then thisRow.Delete()
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
         Finally
@@ -1136,28 +1145,31 @@ Public Class Main
                     ' only rows that are "Ready" or "Failure", as the closing message tells the
                     ' user.
                     If r("Status") <> "Success!" Then 'if the source file hasn't been successfully uploaded yet then...
-                        progress.Message2 = "Uploading File " & r("Name").ToString
-                        progress.Refresh()
+                        progress.OnWindowThread(Sub()
+                                                    progress.Message2 = "Uploading File " & r("Name").ToString
+                                                    progress.Refresh()
+                                                End Sub)
                         ' insertDocument returns 1 or 0 as Object, which converts to Integer here.
                         result = insertDocument(r("FullName"), r("Name"), r("KeyWords"), progress) 'set a local variable as the result after calling the function to call the SQL database
+                        ' The grid shows the table, so its rows change on the form's thread.
                         If result = 1 Then 'if the source file is successfully uploaded to the DB then..
-                            r("Status") = "Success!"
+                            MainForm.Invoke(New System.Windows.Forms.MethodInvoker(Sub() r("Status") = "Success!"))
                         Else
-                            r("Status") = "Failure"
+                            MainForm.Invoke(New System.Windows.Forms.MethodInvoker(Sub() r("Status") = "Failure"))
                             failureFlag = 1
                         End If
                         Dim n As String = r("deleteCheckBox").ToString
-                        ' The column is String, so only the text "True" deletes the original.
-                        ' getFiles stores "True", and the Boolean True stored by
-                        ' addToselectedFilesTable is held as that same text.
-                        If r("deleteCheckBox").ToString = "True" Then
+                        ' Only a file that is stored is deleted. The column is String, so only the
+                        ' text "True" deletes the original. getFiles stores "True", and the Boolean
+                        ' True stored by addToselectedFilesTable is held as that same text.
+                        If result = 1 AndAlso r("deleteCheckBox").ToString = "True" Then
                             deleteSourceFile(r("FullName"))
                         End If
                     End If
                     i = i + 1
                     ' i counts every row, skipped ones included, so after the last row it equals
                     ' the row count set as pb2PassMax.
-                    progress.pb2CurrentValue = i
+                    progress.OnWindowThread(Sub() progress.pb2CurrentValue = i)
                     ' The flag is checked only between files, so the file being sent always
                     ' finishes first.
                     If StopUploadRequested = True Then Exit For
@@ -1171,6 +1183,10 @@ Public Class Main
                     MsgBox("One or more of your files did not successfully Upload. You can try again by clicking on ''Upload'' again, or you can start over by re-selecting the files that failed.", MsgBoxStyle.Information)
                 End If
             Catch ex As Exception
+                ' The upload ends here too, so its progress window closes and the form takes
+                ' input again.
+                MainForm.Invoke(New System.Windows.Forms.MethodInvoker(AddressOf progress.Close))
+                MainForm.Invoke(MainForm.enableDelegate)
                 MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
                 GC.Collect()
             Finally

@@ -131,6 +131,7 @@ Public Class ProgressBarWindow
     End Property
 
     Private Sub ProgressBarWindow_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        myTimer.Stop()
         Me.Dispose()
     End Sub
 
@@ -158,7 +159,24 @@ Public Class ProgressBarWindow
     Public Sub StopTimer()
         ' ProgressBar throws if Maximum is below 100.
         ProgressBar1.Value = 100
+        myTimer.Stop()
         exitTimer = True
+    End Sub
+
+    ''' <summary>
+    ''' Runs action on the window's own thread, as the upload and timer threads must for any
+    ''' change to the window. Once a Cancel has closed the window there is nothing left to change,
+    ''' and Invoke's InvalidOperationException is passed over.
+    ''' </summary>
+    Public Sub OnWindowThread(ByVal action As MethodInvoker)
+        If Not InvokeRequired Then
+            action()
+        Else
+            Try
+                Invoke(action)
+            Catch ex As InvalidOperationException
+            End Try
+        End If
     End Sub
 
     Private Sub TimerEventProcessor(ByVal myObject As Object, ByVal myEventArgs As EventArgs)
@@ -170,18 +188,22 @@ Public Class ProgressBarWindow
 
     Private Sub runTimer()
 
+        ' The timer runs on the window's thread, with this handler once however many files.
+        RemoveHandler myTimer.Tick, AddressOf TimerEventProcessor
         AddHandler myTimer.Tick, AddressOf TimerEventProcessor
 
         ' The interval works out to ten times fileSize in milliseconds; 15661952 bytes gives
         ' fileSize 2 and a 20 ms tick. Below 0.8 the bar is filled at once.
         Dim fileSize As Double = uploadFileSize / 7830976
         If fileSize < 0.8 Then
-            ProgressBar1.Value = 100
+            OnWindowThread(Sub() ProgressBar1.Value = 100)
         Else
             Dim requiredTime As Double = 1000 / (100 / fileSize)
 
-            myTimer.Interval = CInt(requiredTime)
-            myTimer.Start()
+            OnWindowThread(Sub()
+                               myTimer.Interval = CInt(requiredTime)
+                               myTimer.Start()
+                           End Sub)
         End If
 
         ' Runs until StopTimer or Cancel sets exitTimer.

@@ -1,20 +1,24 @@
 Public Class PropertiesWindow
     Inherits System.Windows.Forms.Form
     Private selectedPage As Integer
+    ' The Password column as loaded, which the two password boxes show until it is changed.
+    Private loadedPassword As String = ""
 
     Private Sub SavePropertiesButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SavePropertiesButton.Click
 
         If Trim(TextBox1.Text) = Trim(TextBox2.Text) Then
-            saveProperties()
-            MsgBox("Options have been saved", MsgBoxStyle.OkOnly + MsgBoxStyle.Information)
-            deleteByDefault = defaultDeleteFilesCheckBox.CheckState
-            Me.Close()
+            ' A save that failed has shown its error; the window stays open with the options.
+            If saveProperties() Then
+                MsgBox("Options have been saved", MsgBoxStyle.OkOnly + MsgBoxStyle.Information)
+                deleteByDefault = defaultDeleteFilesCheckBox.CheckState
+                Me.Close()
+            End If
         Else
             MsgBox("The passwords must match.", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End If
 
     End Sub
-    Private Sub saveProperties()
+    Private Function saveProperties() As Boolean
         Dim mysqlConn As New SqlClient.SqlConnection
         Dim mysqlCmd As New SqlClient.SqlCommand
 
@@ -32,12 +36,17 @@ Public Class PropertiesWindow
             mysqlCmd.Parameters.Add("@passwordHint", SqlDbType.NVarChar)
 
             mysqlCmd.Parameters("@defaultDeleteFiles").Value = defaultDeleteFilesCheckBox.Checked
-            mysqlCmd.Parameters("@Password").Value = Trim(TextBox1.Text)
+            ' A new password is stored as PasswordDialog.HashPassword makes it. No password stays
+            ' blank, and the stored value, left in the boxes as loaded, is kept as it is.
+            Dim password As String = Trim(TextBox1.Text)
+            If password <> "" AndAlso password <> loadedPassword Then password = PasswordDialog.HashPassword(password)
+            mysqlCmd.Parameters("@Password").Value = password
             mysqlCmd.Parameters("@passwordHint").Value = Trim(TextBox3.Text)
 
             mysqlCmd.ExecuteNonQuery()
 
             mysqlCmd.Parameters.Clear()
+            saveProperties = True
 
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)
@@ -49,7 +58,7 @@ Public Class PropertiesWindow
             mysqlCmd.Dispose()
         End Try
 
-    End Sub
+    End Function
 
     Private Sub CancelButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelPropertiesButton.Click
 
@@ -89,6 +98,7 @@ Public Class PropertiesWindow
             If reader.HasRows Then
 
                 If IsDBNull(reader.Item(1)) = False Then
+                    loadedPassword = reader.Item(1)
                     TextBox1.Text = reader.Item(1)
                     TextBox2.Text = reader.Item(1)
                 End If

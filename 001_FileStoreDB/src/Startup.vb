@@ -321,9 +321,10 @@ Public Module Startup
             Dim processes() As Process = _
                 Process.GetProcessesByName(process_name)
 
-            ' See if there is more than one process.
+            ' See if there is more than one process. Main runs no message loop yet, which
+            ' Application.Exit would end, so this process itself ends.
             If processes.Length > 1 Then
-                Application.Exit()
+                Environment.Exit(0)
             End If
 
         Catch ex As Exception

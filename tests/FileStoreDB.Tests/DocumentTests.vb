@@ -60,13 +60,13 @@ Public Class DocumentTests
     End Sub
 
     ''' <summary>
-    ''' Clicks Upload Files (and, if asked, the progress window's Cancel at once), then waits
+    ''' Clicks Upload Files (and does what is asked with its progress window at once), then waits
     ''' until the upload has ended and closed its progress window.
     ''' </summary>
-    Private Function UploadAll(Optional ByVal cancel As Boolean = False) As FileStoreDB.ProgressBarWindow
+    Private Function UploadAll(Optional ByVal during As Action(Of FileStoreDB.ProgressBarWindow) = Nothing) As FileStoreDB.ProgressBarWindow
         CallPrivate(form, "ButtonUpload_Click", Nothing, EventArgs.Empty)
         Dim progress As FileStoreDB.ProgressBarWindow = Application.OpenForms.OfType(Of FileStoreDB.ProgressBarWindow)().Single()
-        If cancel Then Find(Of Button)(progress, "CancelUploadButton").PerformClick()
+        If during IsNot Nothing Then during(progress)
         Dim upload As Button = Find(Of Button)(form, "ButtonUpload")
         DialogAnswerer.WaitFor(Function() FileStoreDB.Main.selectedFilesTable.Rows(0)("Status").ToString <> "Ready" AndAlso upload.Enabled AndAlso Not progress.Visible)
         Return progress
@@ -74,13 +74,26 @@ Public Class DocumentTests
 
     ''' <summary>
     ''' The upload closes its progress window and the grid shows each row's new Status without
-    ''' a further repaint: the Status cell on screen is the same before and after one.
+    ''' a further repaint: the Status cell on screen is the same before and after one. It
+    ''' changes the grid's rows and the progress window on the form's thread only: Mono's check
+    ''' of that is on while it runs, and no other thread changes a row.
     ''' </summary>
     <Fact>
     Public Sub UploadStoresTheSelectedFilesAndClosesItsProgressWindow()
         Dim contents()() As Byte = {New Byte() {1, 2, 3, 0, 255}, Enumerable.Range(0, 20000).Select(Function(i) CByte(i Mod 251)).ToArray()}
         AddRows(contents, "upload")
-        Assert.False(UploadAll().Visible)
+        Dim formThread As Threading.Thread = Threading.Thread.CurrentThread
+        Dim elsewhere As New List(Of String)
+        Dim onChange As DataColumnChangeEventHandler = Sub(sender, e) If Threading.Thread.CurrentThread IsNot formThread Then elsewhere.Add(e.Column.ColumnName)
+        AddHandler FileStoreDB.Main.selectedFilesTable.ColumnChanged, onChange
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Assert.False(UploadAll().Visible)
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+            RemoveHandler FileStoreDB.Main.selectedFilesTable.ColumnChanged, onChange
+        End Try
+        Assert.Empty(elsewhere)
         Dim grid As DataGrid = Find(Of DataGrid)(form, "resultsGrid")
         Dim status As Rectangle = Rectangle.Intersect(Screen.PrimaryScreen.Bounds, grid.RectangleToScreen(grid.GetCellBounds(1, GridColumnTests.StyleIndex(grid, "Status"))))
         Dim shown() As Byte = ScreenShot(status)
@@ -107,7 +120,7 @@ Public Class DocumentTests
     <Fact>
     Public Sub CancelledUploadDoesNotStopTheNext()
         AddRows(New Byte()() {New Byte() {1}, New Byte() {2}}, "cancelled")
-        UploadAll(cancel:=True)
+        UploadAll(Sub(progress) Find(Of Button)(progress, "CancelUploadButton").PerformClick())
         Assert.Equal("Ready", FileStoreDB.Main.selectedFilesTable.Rows(1)("Status"))
         AddRows(New Byte()() {New Byte() {3}, New Byte() {4}}, "next")
         UploadAll()
@@ -116,6 +129,75 @@ Public Class DocumentTests
             Assert.Equal("Success!", FileStoreDB.Main.selectedFilesTable.Rows(i)("Status"))
             Assert.NotNull(StandIn.Scalar("SELECT RecordNumber FROM Documents WHERE DocumentName = @p0", tag & "next" & i & ".bin"))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' A click on a row's Remove button while the upload runs (sending its first file, of 8 MB)
+    ''' is not taken: both files are stored.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoveIsNotTakenWhileUploading()
+        AddRows(New Byte()() {New Byte(8000000) {}, New Byte() {6}}, "busy")
+        Dim grid As DataGrid = Find(Of DataGrid)(form, "resultsGrid")
+        Dim remove As Rectangle = grid.RectangleToScreen(grid.GetCellBounds(1, GridColumnTests.StyleIndex(grid, " ")))
+        UploadAll(Sub(progress)
+                      progress.Location = New Point(0, Screen.PrimaryScreen.Bounds.Bottom - progress.Height)
+                      DialogAnswerer.WaitFor(Function() Not Find(Of Button)(form, "ButtonUpload").Enabled)
+                      ClickScreen(New Point(remove.X + remove.Width \ 2, remove.Y + remove.Height \ 2))
+                  End Sub)
+        Assert.Empty(answerer.Messages)
+        Assert.Equal(New String() {"Success!", "Success!"}, FileStoreDB.Main.selectedFilesTable.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Status"))))
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+    Private Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal screen As Integer, ByVal x As Integer, ByVal y As Integer, ByVal delay As ULong) As Integer
+    Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal button As UInteger, ByVal press As Boolean, ByVal delay As ULong) As Integer
+
+    ''' <summary>
+    ''' A left click at a point of the screen, through the X server as the mouse makes it.
+    ''' </summary>
+    Private Shared Sub ClickScreen(ByVal p As Point)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XTestFakeMotionEvent(display, -1, p.X, p.Y, 0)
+        XTestFakeButtonEvent(display, 1, True, 0)
+        XTestFakeButtonEvent(display, 1, False, 0)
+        XCloseDisplay(display)
+    End Sub
+
+    ''' <summary>
+    ''' A file that could not be stored (the server can't be reached) is kept, though Delete
+    ''' Original is ticked.
+    ''' </summary>
+    <Fact>
+    Public Sub FailedUploadKeepsTheOriginal()
+        AddRows(New Byte()() {New Byte() {7}}, "failed")
+        FileStoreDB.Main.selectedFilesTable.Rows(0)("deleteCheckBox") = "True"
+        Dim computer As String = FileStoreDB.Main.ComputerName
+        FileStoreDB.Main.ComputerName = "no-such-host.invalid"
+        Try
+            UploadAll()
+            DialogAnswerer.WaitFor(Function() answerer.Messages.Count = 2)
+        Finally
+            FileStoreDB.Main.ComputerName = computer
+        End Try
+        Assert.Equal("Failure", FileStoreDB.Main.selectedFilesTable.Rows(0)("Status"))
+        Assert.True(IO.File.Exists(CStr(FileStoreDB.Main.selectedFilesTable.Rows(0)("FullName"))))
+    End Sub
+
+    ''' <summary>
+    ''' An error in the upload loop (a KeyWords cell left null, as Ctrl+0 in the grid leaves it)
+    ''' ends the upload: its progress window closes and Upload Files can be clicked again.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadErrorEndsTheUpload()
+        AddRows(New Byte()() {New Byte() {8}}, "error")
+        FileStoreDB.Main.selectedFilesTable.Rows(0)("KeyWords") = DBNull.Value
+        CallPrivate(form, "ButtonUpload_Click", Nothing, EventArgs.Empty)
+        Dim progress As FileStoreDB.ProgressBarWindow = Application.OpenForms.OfType(Of FileStoreDB.ProgressBarWindow)().Single()
+        DialogAnswerer.WaitFor(Function() answerer.Messages.Count > 0)
+        Assert.True(Find(Of Button)(form, "ButtonUpload").Enabled)
+        Assert.False(progress.Visible)
     End Sub
 
     ''' <summary>
@@ -163,44 +245,58 @@ Public Class DocumentTests
         Dim data() As Byte = {9, 8, 7, 0, 6}
         Stored("open.bin", "open", data)
         FirstStartTests.Startup(Of Object)("maintenanceTempDir")
-        ClickOpen("OpenButton")
+        ClickOpen("open.bin", "OpenButton")
         Assert.Equal(data, IO.File.ReadAllBytes(Path.Combine(Application.StartupPath, "temp", tag & "open.bin")))
     End Sub
 
     ''' <summary>
     ''' The Open/Save dialog's answer picks the action: Cancel writes nothing and asks nothing,
-    ''' Save writes the stored bytes where the user chose.
+    ''' Save writes the stored bytes of the row clicked where the user chose.
     ''' </summary>
     <Fact>
     Public Sub SaveWritesTheStoredBytesWhereChosenAndCancelNothing()
         Dim data() As Byte = Enumerable.Range(0, 5000).Select(Function(i) CByte(i Mod 7)).ToArray()
         Stored("save.bin", "save", data)
+        Stored("zz.bin", "save", New Byte() {1})
         Dim target As String = Path.Combine(Path.GetTempPath(), tag & "chosen.bin")
-        Dim asked As Boolean = False
+        Dim offered As String = Nothing
         answerer.Answer = Function(dialog As Form)
                               Dim save As Button = dialog.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Save")
                               If save Is Nothing OrElse TypeOf dialog Is FileStoreDB.OpenSaveDialogBox Then Return False
-                              asked = True
-                              dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.Text = tag & "save.bin").Text = target
+                              Dim name As ComboBox = dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.Text.StartsWith(tag))
+                              offered = name.Text
+                              name.Text = target
                               save.PerformClick()
                               Return True
                           End Function
-        ClickOpen("CancelBtn")
-        Assert.False(asked)
+        ClickOpen("save.bin", "CancelBtn")
+        Assert.Null(offered)
         Assert.False(IO.File.Exists(Path.Combine(Application.StartupPath, "temp", tag & "save.bin")))
-        ClickOpen("SaveButton")
-        Assert.True(asked)
+        ClickOpen("save.bin", "SaveButton")
+        Assert.Equal(tag & "save.bin", offered)
         Assert.Equal(data, IO.File.ReadAllBytes(target))
     End Sub
 
     ''' <summary>
-    ''' Lists this test's files, makes the first current and clicks its Open button, answering
-    ''' the Open/Save dialog with the named button.
+    ''' Lists this test's files sorted by Name, last first, as a click on that header sorts
+    ''' them, and makes the named one current.
     ''' </summary>
-    Private Sub ClickOpen(ByVal answer As String)
-        CallPrivate(form, "findAllButton_Click", Nothing, EventArgs.Empty)
+    Private Sub ShowSorted(ByVal name As String)
+        CallPrivate(form, "RemoveFoundFilesButton_Click", Nothing, EventArgs.Empty)
+        Find(Of TextBox)(form, "SearchBox").Text = tag
+        CallPrivate(form, "FindFiles_Click", Nothing, EventArgs.Empty)
         Dim grid As DataGrid = Find(Of DataGrid)(form, "foundResultsGrid")
-        grid.CurrentRowIndex = ListedNames().FindIndex(Function(n) n.StartsWith(tag))
+        Dim view As DataView = CType(CType(grid.BindingContext(grid.DataSource, grid.DataMember), CurrencyManager).List, DataView)
+        view.Sort = "Name DESC"
+        grid.CurrentRowIndex = view.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CStr(r("Name")) = tag & name)
+    End Sub
+
+    ''' <summary>
+    ''' Makes the named file current in the sorted list and clicks its Open button, answering the
+    ''' Open/Save dialog with the named button.
+    ''' </summary>
+    Private Sub ClickOpen(ByVal name As String, ByVal answer As String)
+        ShowSorted(name)
         Dim previous As Func(Of Form, Boolean) = answerer.Answer
         answerer.Answer = Function(dialog As Form)
                               If TypeOf dialog Is FileStoreDB.OpenSaveDialogBox Then
@@ -213,15 +309,31 @@ Public Class DocumentTests
         answerer.Answer = previous
     End Sub
 
+    ''' <summary>
+    ''' Delete, confirmed, removes the row clicked in the sorted list, from the list and the
+    ''' database, and no other.
+    ''' </summary>
     <Fact>
     Public Sub DeleteRemovesOnlyThatFile()
         Dim gone As Integer = Stored("gone.txt", "x", New Byte() {1})
         Stored("kept.txt", "x", New Byte() {2})
-        Assert.Equal(1, CInt(CallPrivate(form, "deleteDocument", gone.ToString())))
+        ShowSorted("gone.txt")
+        answerer.Answer = Function(dialog As Form)
+                              Dim yes As Button = dialog.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "Yes")
+                              If yes IsNot Nothing Then yes.PerformClick()
+                              Return yes IsNot Nothing
+                          End Function
+        CallPrivate(form, "deleteButtonColumn_Click", Nothing, "  ", "")
+        Assert.Equal(New String() {tag & "kept.txt"}, ListedNames())
         Assert.Null(StandIn.Scalar("SELECT RecordNumber FROM Documents WHERE RecordNumber = @p0", gone))
         Assert.NotNull(StandIn.Scalar("SELECT RecordNumber FROM Documents WHERE DocumentName = @p0", tag & "kept.txt"))
     End Sub
 
+    ''' <summary>
+    ''' The options are saved and loaded back, the password hashed: it is neither stored nor
+    ''' shown, and the start's password box takes it (after a wrong one), also once the options
+    ''' are saved again unchanged. A save that fails leaves the window open.
+    ''' </summary>
     <Fact>
     Public Sub OptionsAreSavedAndLoadedBack()
         Dim options As New FileStoreDB.PropertiesWindow()
@@ -232,12 +344,44 @@ Public Class DocumentTests
         Find(Of CheckBox)(options, "defaultDeleteFilesCheckBox").Checked = True
         CallPrivate(options, "SavePropertiesButton_Click", Nothing, EventArgs.Empty)
         Assert.Equal(New String() {"Options have been saved"}, answerer.Messages)
+        Dim stored As String = CStr(StandIn.Scalar("SELECT Password FROM UserSettings WHERE userName = 'Primary '"))
+        Assert.DoesNotContain("secret", stored)
         Dim reopened As New FileStoreDB.PropertiesWindow()
         reopened.Show()
-        Assert.Equal("secret", Find(Of TextBox)(reopened, "TextBox1").Text)
+        Assert.DoesNotContain("secret", Find(Of TextBox)(reopened, "TextBox1").Text)
         Assert.Equal("my hint", Find(Of TextBox)(reopened, "TextBox3").Text)
         Assert.True(Find(Of CheckBox)(reopened, "defaultDeleteFilesCheckBox").Checked)
-        reopened.Close()
+        CallPrivate(reopened, "SavePropertiesButton_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(stored, StandIn.Scalar("SELECT Password FROM UserSettings WHERE userName = 'Primary '"))
+
+        answerer.Messages.Clear()
+        Dim attempts As New Queue(Of String)(New String() {"wrong", "secret"})
+        answerer.Answer = Function(dialog As Form)
+                              If Not TypeOf dialog Is FileStoreDB.PasswordDialog Then Return False
+                              ' After the wrong one, waits until its error box is answered.
+                              If answerer.Messages.Count < 2 - attempts.Count Then Return True
+                              If attempts.Count = 0 Then dialog.Close() : Return True
+                              Find(Of TextBox)(dialog, "TextBox1").Text = attempts.Dequeue()
+                              ' Clicked once this answer returns: the error box it may show is answered later.
+                              dialog.BeginInvoke(New MethodInvoker(AddressOf Find(Of Button)(dialog, "EnterButton").PerformClick))
+                              Return True
+                          End Function
+        FirstStartTests.Startup(Of Object)("verifyPassword")
+        Assert.Empty(attempts)
+        Assert.Equal(New String() {"The Password is incorrect."}, answerer.Messages)
+
+        Dim failing As New FileStoreDB.PropertiesWindow()
+        failing.Show()
+        Dim computer As String = FileStoreDB.Main.ComputerName
+        FileStoreDB.Main.ComputerName = "no-such-host.invalid"
+        Try
+            CallPrivate(failing, "SavePropertiesButton_Click", Nothing, EventArgs.Empty)
+        Finally
+            FileStoreDB.Main.ComputerName = computer
+        End Try
+        Assert.DoesNotContain("Options have been saved", answerer.Messages)
+        Assert.True(failing.Visible)
+        failing.Close()
         StandIn.Scalar("UPDATE UserSettings SET Password = NULL, defaultDeleteFiles = 0 WHERE userName = 'Primary '")
     End Sub
 

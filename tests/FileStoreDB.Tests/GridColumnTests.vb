@@ -46,9 +46,14 @@ Public Class GridColumnTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' The grid sorted by Name, last first, as a click on that header sorts it: b.txt shows
+    ''' first, and its Remove button removes it.
+    ''' </summary>
     <Fact>
     Public Sub RemoveButtonRemovesThatRow()
-        ClickCell(1, StyleIndex(grid, " "))
+        CType(CType(grid.BindingContext(grid.DataSource, grid.DataMember), CurrencyManager).List, DataView).Sort = "Name DESC"
+        ClickCell(0, StyleIndex(grid, " "))
         Assert.Equal(1, FileStoreDB.Main.selectedFilesTable.Rows.Count)
         Assert.Equal("a.txt", FileStoreDB.Main.selectedFilesTable.Rows(0)("Name"))
     End Sub
