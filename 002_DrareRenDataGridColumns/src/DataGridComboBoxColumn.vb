@@ -151,6 +151,9 @@ Public Class DataGridComboBoxColumn
             BTN.Clicked = False
             BTN.Image = ReadImage(MLW.Text)
         Catch ex As Exception
+            BTN.Clicked = False
+            BTN.Image = ReadImage(MLW.Text)
+            MessageBox.Show(ex.Message, "DataGridColumns .NET assembly", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -653,7 +656,7 @@ Public Class DataGridComboBoxColumn
         Dim resp As Integer
         Dim RowCl As DataGridCell
         Try
-            If Me.ReadOnly Then Exit Sub
+            If Me.ReadOnly Or [ReadOnly] Then Exit Sub
             Try
                 DataType.Text =
                 Replace(DataGridTableStyle.DataGrid.DataSource.GetType.ToString, "System.Data.", "")
@@ -722,7 +725,7 @@ Public Class DataGridComboBoxColumn
                     .SelectedValue = DBNull.Value
                 End Try
 
-                CurrentValue = IIf(PreviousText.Text = String.Empty, PreviousText, GetColumnValueAtRow(Source, Rownum))
+                CurrentValue = IIf(PreviousText.Text = String.Empty, PreviousText.Text, GetColumnValueAtRow(Source, Rownum))
 
                 If Not InstantText Is Nothing Then
                     .SelectedValue = InstantText
@@ -883,7 +886,7 @@ Public Class DataGridComboBoxColumn
                         condition.Text = .ChildFields(ttt) & " = "
                         resp = ColumnDataType(Mid(Tbl.Rows(dgrd.CurrentRowIndex).Item(.MasterFields(ttt)).GetType.ToString, 8))
                         If resp < 2 Then
-                            condition.Text = condition.Text & "'" & Replace(Tbl.Rows(dgrd.CurrentRowIndex).Item(.MasterFields(ttt)), "'", Chr(34)) & "'"
+                            condition.Text = condition.Text & "'" & Replace(Tbl.Rows(dgrd.CurrentRowIndex).Item(.MasterFields(ttt)), "'", "''") & "'"
                         ElseIf resp = 2 Then
                             condition.Text = condition.Text + ("'" + Tbl.Rows(dgrd.CurrentRowIndex).Item(.MasterFields(ttt)) + "'")
                         ElseIf resp = 3 Then
@@ -996,7 +999,7 @@ Public Class DataGridComboBoxColumn
                         condition.Text = " and " & .ChildFields(ttt) & " = "
                         resp = ColumnDataType(Mid(Tbl.Rows(vlppatm).Item(.MasterFields(ttt)).GetType.ToString, 8))
                         If resp < 2 Then
-                            condition.Text = condition.Text & "'" & Replace(Tbl.Rows(vlppatm).Item(.MasterFields(ttt)), "'", Chr(34)) & "'"
+                            condition.Text = condition.Text & "'" & Replace(Tbl.Rows(vlppatm).Item(.MasterFields(ttt)), "'", "''") & "'"
                         ElseIf resp = 2 Then
                             condition.Text = condition.Text + ("'" + Tbl.Rows(vlppatm).Item(.MasterFields(ttt)) + "'")
                         ElseIf resp = 3 Then
@@ -1106,7 +1109,7 @@ Public Class DataGridComboBoxColumn
         info.Height = combo.Height
         info.Visible = True
         While NewLineIndex <> -1
-            NewLineIndex = info.Text.IndexOf("r\n", NewLineIndex + 1)
+            NewLineIndex = info.Text.IndexOf(vbCrLf, NewLineIndex + 1)
             NewLines += 1
         End While
         Return DataGridTableStyle.DataGrid.Font.Height * NewLines + MGWIDTH
@@ -1170,6 +1173,8 @@ Public Class DataGridComboBoxColumn
                                            ColorInfo(SystemInformation.UserName).ForeColor))
             DrawCellText(g, Bounds, Text, BackBrush, ForeBrush, AlignToRight)
         End If
+        BackBrush.Dispose()
+        ForeBrush.Dispose()
     End Sub
 
     Protected Sub PaintText(g As Graphics, Bounds As Rectangle, Source As CurrencyManager, RowNum As Integer,
@@ -1196,7 +1201,7 @@ Public Class DataGridComboBoxColumn
                             dgrd = .Parent
                             ds = dgrd.DataSource
                             Tbl = ds.Tables(0)
-                            whereText = New TextInfo(DisplayMember.Text & "=" & Text)
+                            whereText = New TextInfo(ValueMember.Text & "=" & Text)
                             For ttt = 0 To 255
                                 If Not .ChildFields(ttt) = "" Then
                                     condition = " and " & .ChildFields(ttt) & " = "
@@ -1322,6 +1327,7 @@ Public Class DataGridComboBoxColumn
         g.FillRectangle(Brush1, r)
         r.Offset(0, MGWIDTH)
         r.Height -= MGWIDTH
+        rf = r
         g.DrawString(CellText, DataGridTableStyle.DataGrid.Font, Brush2, rf, s)
         s.Dispose()
     End Sub
@@ -1579,13 +1585,17 @@ Public Class DataGridComboBoxColumn
 
         Private Sub DataGridBtn_Leave(sender As Object, e As EventArgs) Handles MyBase.LostFocus, MyBase.MouseLeave
             If Not Clicked Then
+                Dim shown As Image = Image
                 Image = ReadImage(MLW.Text)
+                If shown IsNot Nothing Then shown.Dispose()
             End If
         End Sub
 
         Private Sub DataGridBtn_Hover(sender As Object, e As EventArgs) Handles MyBase.GotFocus, MyBase.MouseHover, MyBase.MouseEnter
             If Not Clicked Then
+                Dim shown As Image = Image
                 Image = ReadImage(MLW2.Text)
+                If shown IsNot Nothing Then shown.Dispose()
             End If
         End Sub
     End Class

@@ -418,7 +418,7 @@ Public Class DataGridDateTimeColumn
                 ByVal InstantText As String, _
                 ByVal CellIsVisible As Boolean)
 
-        If Me.ReadOnly Then Exit Sub
+        If Me.ReadOnly Or [ReadOnly] Then Exit Sub
 
         ' The x,y coordinates of the control are adjusted
         ' to compensate for the left and top borders 
@@ -464,7 +464,6 @@ Public Class DataGridDateTimeColumn
             .box.Text = String.Empty
 
             Dim r As Rectangle = Bounds
-            m_originalCell.Text = .box.Text
 
             If CellIsVisible Then
                 Bounds.Offset(m_xMargin, m_yMargin)
@@ -516,13 +515,13 @@ Public Class DataGridDateTimeColumn
                             .box.Text = originalDate.Year.ToString.PadLeft(4, "0") & txtBox.box.DelimiterChar & originalDate.Month.ToString.PadLeft(2, "0") & txtBox.box.DelimiterChar & originalDate.Day.ToString.PadLeft(2, "0")
                         Case DateTimeTextBox.Stencils.HHMM12
                             Dim hh As String = CInt(originalDate.Hour - IIf(originalDate.Hour > 12, 12, 0)).ToString.PadLeft(2, "0")
-                            .AMPM.Text = IIf(originalDate.Hour > 12, "PM", "AM")
+                            .AMPM.Text = IIf(originalDate.Hour >= 12, "PM", "AM")
                             .box.Text = hh & txtBox.box.DelimiterChar & originalDate.Minute.ToString.PadLeft(2, "0")
                         Case DateTimeTextBox.Stencils.HHMM24
                             .box.Text = originalDate.Hour.ToString.PadLeft(2, "0") & txtBox.box.DelimiterChar & originalDate.Minute.ToString.PadLeft(2, "0")
                         Case DateTimeTextBox.Stencils.HHMMSS12
                             Dim hh As String = CInt(originalDate.Hour - IIf(originalDate.Hour > 12, 12, 0)).ToString.PadLeft(2, "0")
-                            .AMPM.Text = IIf(originalDate.Hour > 12, "PM", "AM")
+                            .AMPM.Text = IIf(originalDate.Hour >= 12, "PM", "AM")
                             .box.Text = hh & txtBox.box.DelimiterChar & originalDate.Minute.ToString.PadLeft(2, "0") & txtBox.box.DelimiterChar & originalDate.Second.ToString.PadLeft(2, "0")
                         Case DateTimeTextBox.Stencils.HHMMSS24
                             .box.Text = originalDate.Hour.ToString.PadLeft(2, "0") & txtBox.box.DelimiterChar & originalDate.Minute.ToString.PadLeft(2, "0") & txtBox.box.DelimiterChar & originalDate.Second.ToString.PadLeft(2, "0")
@@ -543,6 +542,8 @@ Public Class DataGridDateTimeColumn
             End Try
 
             m_SaveText = .box.Text
+            ' The cell's own value, which RestoreCell puts back.
+            m_originalCell.Text = .box.Text
 
             If Not InstantText Is Nothing Then .box.Text = InstantText
             .box.RightToLeft = Me.DataGridTableStyle.DataGrid.RightToLeft
@@ -643,9 +644,10 @@ Public Class DataGridDateTimeColumn
         End With
 
         Do While index <> -1
-            index = back_rect.Text.IndexOf("r\n", index + 1)
+            index = back_rect.Text.IndexOf(vbCrLf, index + 1)
             lines += 1
         Loop
+        GetPreferredHeight = Me.DataGridTableStyle.DataGrid.Font.Height * lines + m_yMargin
 
     End Function
 
@@ -773,6 +775,8 @@ Public Class DataGridDateTimeColumn
                 DataGridTableStyle.ForeColor, _
                 GetCellColors(SystemInformation.UserName).ForeColor)), Color))
         DrawCell(g, Bounds, s, BackBrush, ForeBrush, AlignToRight)
+        BackBrush.Dispose()
+        ForeBrush.Dispose()
 
     End Sub
 
@@ -1044,6 +1048,7 @@ Public Class DataGridDateTimeColumn
         ' Draw Text
         r.Offset(0, m_yMargin)
         r.Height -= m_yMargin
+        rf = r
 
         g.DrawString(rtfText, _
                         Me.DataGridTableStyle.DataGrid.Font, ForeBrush, rf, sf)

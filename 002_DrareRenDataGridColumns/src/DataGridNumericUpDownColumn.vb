@@ -181,7 +181,7 @@ Public Class DataGridNumericUpDownColumn
     End Function
 
     Protected Overrides Sub Edit(ByVal Source As CurrencyManager, ByVal Rownum As Integer, ByVal Bounds As Rectangle, ByVal [ReadOnly] As Boolean, ByVal InstantText As String, ByVal CellIsVisible As Boolean)
-        If Me.ReadOnly Then
+        If Me.ReadOnly Or [ReadOnly] Then
             Return
         End If
         Dim Value_Types As Type
@@ -221,7 +221,6 @@ Public Class DataGridNumericUpDownColumn
         With NumericUpDown
             .Text = String.Empty
             Dim r As Rectangle = Bounds
-            empty.Text = .Text
             If CellIsVisible Then
                 Bounds.Offset(Me.RightX, Me.RightY)
                 Bounds.Width -= (Me.RightX * 2)
@@ -237,6 +236,8 @@ Public Class DataGridNumericUpDownColumn
                 .Text = GetText(GetColumnValueAtRow(Source, Rownum))
             Catch exc As FormatException
             End Try
+            ' The cell's own value, which RollBack puts back.
+            empty.Text = .Text
 
             Me.LastControlText = .Text
             If Not InstantText Is Nothing Then
@@ -345,9 +346,10 @@ Public Class DataGridNumericUpDownColumn
         End With
         Do
             While NewLineIndex <> -1
-                NewLineIndex = ValueText.Text.IndexOf("r\n", NewLineIndex + 1)
+                NewLineIndex = ValueText.Text.IndexOf(vbCrLf, NewLineIndex + 1)
                 NewLines += 1
             End While
+            Return Me.DataGridTableStyle.DataGrid.Font.Height * NewLines + RightY
         Loop
     End Function
 
@@ -377,6 +379,8 @@ Public Class DataGridNumericUpDownColumn
         foreBrush = New SolidBrush(CType(IIf(Source.Position = RowNum And parent.IsSelected(RowNum), DataGridTableStyle.SelectionForeColor, IIf(GetDayNumber(SystemInformation.UserName).ForeColor.Equals(Color.Empty), DataGridTableStyle.ForeColor, GetDayNumber(SystemInformation.UserName).ForeColor)), Color))
 
         PaintText(g, Bounds, Me.GetText(Me.GetColumnValueAtRow(Source, RowNum)), backBrush, foreBrush, AlignToRight)
+        backBrush.Dispose()
+        foreBrush.Dispose()
     End Sub 'Paint
 
     Protected Sub PaintCell(ByVal g As Graphics, ByVal Bounds As Rectangle, ByVal Source As CurrencyManager, ByVal RowNum As Integer, ByVal backBrush As Brush, ByVal foreBrush As Brush, ByVal AlignToRight As Boolean)
@@ -462,6 +466,7 @@ Public Class DataGridNumericUpDownColumn
         g.FillRectangle(backBrush, Rect)
         Rect.Offset(0, RightY)
         Rect.Height -= RightY
+        RectF = Rect
         g.DrawString(Text, Me.DataGridTableStyle.DataGrid.Font, foreBrush, RectF, TextFormat)
         TextFormat.Dispose()
     End Sub

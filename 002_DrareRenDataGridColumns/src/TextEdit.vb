@@ -6,12 +6,14 @@ Public Class TextEdit
     Inherits System.Windows.Forms.RichTextBox
     Public PreProcessKey As Integer
     ''' <summary>
-    ''' Returns False by default, reporting every key message unhandled.
+    ''' Keeps the key of every key message, which the base class then processes, raising the key
+    ''' events.
     ''' </summary>
     Protected Overrides Function ProcessKeyMessage(ByRef m As System.Windows.Forms.Message) As Boolean
         ' WParam is the virtual-key code for key down/up messages, the character code for
         ' character messages.
         PreProcessKey = CType(m.WParam, System.IntPtr).ToInt32
+        Return MyBase.ProcessKeyMessage(m)
     End Function
 
 #Region "Not Empty Only"

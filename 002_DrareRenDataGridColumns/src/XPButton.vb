@@ -191,7 +191,20 @@ Public Class XPButton
     End Property
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then ReleaseColors()
         MyBase.Dispose(disposing)
+    End Sub
+
+    ''' <summary>
+    ''' Releases the brushes and pens SetColor made, before it makes new ones and on Dispose.
+    ''' </summary>
+    Private Sub ReleaseColors()
+        For Each made As IDisposable In New IDisposable() {BorderBrush00, BorderBrush01, BorderBrush02, BorderBrush03, BorderBrush05, _
+                FillBrush01, FillBrush02, FillBrush03, OuterPen01, OuterPen02, OuterPen03, OuterPen04, OuterPen05, InnerPen03, InnerPen04, _
+                InnerPen06, InnerPen07, InnerPen08, InnerPen09, InnerPen10, InnerPen11, InnerPen12, InnerPen13, InnerPen14, InnerPen15, _
+                InnerPen16, InnerPen17, InnerPen18, InnerPen19, InnerPen20, InnerPen21, InnerPen22}
+            If made IsNot Nothing Then made.Dispose()
+        Next
     End Sub
     Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
         state = States.MouseOn
@@ -214,11 +227,11 @@ Public Class XPButton
         MyBase.OnMouseDown(e)
     End Sub
     Protected Overrides Sub OnEnter(ByVal e As EventArgs)
-        Invalidate(Bounds)
+        Invalidate()
         MyBase.OnEnter(e)
     End Sub
     Protected Overrides Sub OnLeave(ByVal e As EventArgs)
-        Invalidate(Bounds)
+        Invalidate()
         MyBase.OnLeave(e)
     End Sub
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
@@ -307,7 +320,7 @@ Public Class XPButton
             If _Image IsNot Nothing Then ControlPaint.DrawImageDisabled(e.Graphics, Image, ImageX, ImageY, BackColor)
             e.Graphics.DrawString(Text, Font, SystemBrushes.ControlText, TextLocation.X, TextLocation.Y)
         Else
-            e.Graphics.FillRectangle(BorderBrush00, New Rectangle(Left, Top, w, h))
+            e.Graphics.FillRectangle(BorderBrush00, New Rectangle(0, 0, w, h))
             Select Case state
                 Case States.Normal
                     e.Graphics.FillRectangle(BorderBrush01, 2, 2, w - 4, h - 7)
@@ -374,6 +387,7 @@ Public Class XPButton
                     Atributes.SetGamma(0.6)
                     Dim _rectangle02 As New Rectangle(ImageX, ImageY, Image.Width, Image.Height)
                     e.Graphics.DrawImage(_Image, _rectangle02, 0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel, Atributes)
+                    Atributes.Dispose()
                 End If
             End If
             e.Graphics.DrawString(Text, Font, SystemBrushes.ControlText, TextLocation.X, TextLocation.Y)
@@ -383,7 +397,7 @@ Public Class XPButton
         ' A click ends the pressed look and returns the button to the normal state.
         If state = States.Clicked Then
             state = States.Normal
-            Invalidate(Bounds)
+            Invalidate()
         End If
         ' DialogResult.None is 0, so a button with no result leaves the form's DialogResult
         ' untouched.
@@ -427,7 +441,10 @@ Public Class XPButton
         Dim _Array00() As Point = _pointArray00
         Dim _graphicsPath00 As New GraphicsPath
         _graphicsPath00.AddLines(_Array00)
+        Dim oldRegion As Region = Region
         Region = New Region(_graphicsPath00)
+        _graphicsPath00.Dispose()
+        If oldRegion IsNot Nothing Then oldRegion.Dispose()
 
         ' This runs on every parent change and every resize, so any BackColor set earlier is
         ' replaced with the Window colour.
@@ -451,7 +468,7 @@ Public Class XPButton
         ' A resize reruns the parent-change work so the region, the corner rectangles and the
         ' brushes match the new size.
         OnParentChanged(e)
-        Invalidate(Bounds)
+        Invalidate()
         MyBase.OnResize(e)
     End Sub
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
@@ -476,6 +493,7 @@ Public Class XPButton
         Dim Width As Integer = Me.Width
         Dim Height As Integer = Me.Height
         Dim DataGridCelle As New ColorInterface
+        ReleaseColors()
         ' Each gradient brush is tied to the rectangle it is created with. The 2-pixel insets keep
         ' the fills inside the 1-pixel border lines.
         BorderBrush00 = DataGridCelle.Brush00(New Rectangle(0, 0, Width, Height))

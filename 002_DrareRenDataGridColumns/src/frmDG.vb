@@ -214,7 +214,7 @@ Public Class frmDG
                         'Here we change so buttons aligns left on not enough space
                         Dim screen As Rectangle = SystemInformation.VirtualScreen
                         'check, if space enough for buttons
-                        If screen.Width - Me.Left <= Me.Width Then
+                        If screen.Right - Me.Left <= Me.Width Then
                             ' When the form reaches the right edge of the virtual screen, the
                             ' buttons move to the left edge. The label is undocked and placed
                             ' after OK at 36+32+5 = 73.
@@ -334,7 +334,7 @@ Public Class frmDG
                     'Here we change so buttons aligns left on not enough space
                     Dim screen As Rectangle = SystemInformation.VirtualScreen
                     'check, if space enough for buttons
-                    If screen.Width - Me.Left <= Me.Width Then
+                    If screen.Right - Me.Left <= Me.Width Then
                         btnCancel.Left = 2
                         btnOk.Left = 36
                         lbl.Dock = DockStyle.None
@@ -442,19 +442,28 @@ Public Class frmDG
 
     Private Sub btnOk_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseEnter
         ' Leaving the button restores the image Load set, so enter and leave must stay paired.
+        ' Each image replaced is released.
+        Dim shown As Image = btnOk.Image
         btnOk.Image = getImg(btngifover)
+        If shown IsNot Nothing Then shown.Dispose()
     End Sub
 
     Private Sub btnOk_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseLeave
+        Dim shown As Image = btnOk.Image
         btnOk.Image = getImg(btngifdown)
+        If shown IsNot Nothing Then shown.Dispose()
     End Sub
 
     Private Sub btnCancel_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseEnter
+        Dim shown As Image = btnCancel.Image
         btnCancel.Image = getImg(btngifnothas)
+        If shown IsNot Nothing Then shown.Dispose()
     End Sub
 
     Private Sub btnCancel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseLeave
+        Dim shown As Image = btnCancel.Image
         btnCancel.Image = getImg(btngifhas)
+        If shown IsNot Nothing Then shown.Dispose()
     End Sub
 
     Private Function getImg(ByVal Pict As String) As Image

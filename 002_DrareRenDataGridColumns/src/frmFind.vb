@@ -316,17 +316,17 @@ Public Class frmFind
             Dim FindItem As Boolean = False
             If StrAdd <> String.Empty Then
                 ' Entries are stored newest first, each followed by the three-character separator
-                ' " ^" & Chr(28). A term already present in that form is not added again, and the
-                ' list is not resaved.
-                FindItem = InStr(mFindList, StrAdd & " ^" & Chr(28)) > 0
+                ' " ^" & Chr(28). A term already present as a whole entry is not added again, and
+                ' the list is not resaved.
+                FindItem = InStr(Chr(28) & mFindList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
                 If FindItem = False Then
                     mFindList = StrAdd & " ^" & Chr(28) & mFindList
-                    Dim pos As Integer = 1
+                    Dim pos As Integer = -2
                     Dim count As Integer = 1
                     Do While True
                         ' count runs one ahead of the separators found, so count = 16 means pos
                         ' holds the fifteenth separator. Searching from pos + 3 starts just past
-                        ' the separator found before.
+                        ' the separator found before, and at 1 for the first.
                         pos = InStr(pos + 3, mFindList, " ^" & Chr(28))
                         count += 1
                         If pos = 0 Or count > 15 Then Exit Do
@@ -364,10 +364,10 @@ Public Class frmFind
         Try
             Dim FindItem As Boolean = False
             If StrAdd <> String.Empty Then
-                FindItem = InStr(mFindReplaceList, StrAdd & " ^" & Chr(28)) > 0
+                FindItem = InStr(Chr(28) & mFindReplaceList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
                 If FindItem = False Then
                     mFindReplaceList = StrAdd & " ^" & Chr(28) & mFindReplaceList
-                    Dim pos As Integer = 1
+                    Dim pos As Integer = -2
                     Dim count As Integer = 1
                     Do While True
                         pos = InStr(pos + 3, mFindReplaceList, " ^" & Chr(28))
