@@ -442,27 +442,27 @@ Public Class frmDG
 
     Private Sub btnOk_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseEnter
         ' Leaving the button restores the image Load set, so enter and leave must stay paired.
-        ' Each image replaced is released.
-        Dim shown As Image = btnOk.Image
-        btnOk.Image = getImg(btngifover)
-        If shown IsNot Nothing Then shown.Dispose()
+        showImage(btnOk, btngifover)
     End Sub
 
     Private Sub btnOk_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseLeave
-        Dim shown As Image = btnOk.Image
-        btnOk.Image = getImg(btngifdown)
-        If shown IsNot Nothing Then shown.Dispose()
+        showImage(btnOk, btngifdown)
     End Sub
 
     Private Sub btnCancel_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseEnter
-        Dim shown As Image = btnCancel.Image
-        btnCancel.Image = getImg(btngifnothas)
-        If shown IsNot Nothing Then shown.Dispose()
+        showImage(btnCancel, btngifnothas)
     End Sub
 
     Private Sub btnCancel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseLeave
-        Dim shown As Image = btnCancel.Image
-        btnCancel.Image = getImg(btngifhas)
+        showImage(btnCancel, btngifhas)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the image read from Pict on the button and releases the one it replaces.
+    ''' </summary>
+    Private Sub showImage(ByVal button As PictureBox, ByVal Pict As String)
+        Dim shown As Image = button.Image
+        button.Image = getImg(Pict)
         If shown IsNot Nothing Then shown.Dispose()
     End Sub
 
