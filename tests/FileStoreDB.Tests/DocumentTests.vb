@@ -286,9 +286,7 @@ Public Class DocumentTests
         Find(Of TextBox)(form, "SearchBox").Text = tag
         CallPrivate(form, "FindFiles_Click", Nothing, EventArgs.Empty)
         Dim grid As DataGrid = Find(Of DataGrid)(form, "foundResultsGrid")
-        Dim view As DataView = CType(CType(grid.BindingContext(grid.DataSource, grid.DataMember), CurrencyManager).List, DataView)
-        view.Sort = "Name DESC"
-        grid.CurrentRowIndex = view.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CStr(r("Name")) = tag & name)
+        grid.CurrentRowIndex = GridColumnTests.SortedByName(grid).Cast(Of DataRowView)().ToList().FindIndex(Function(r) CStr(r("Name")) = tag & name)
     End Sub
 
     ''' <summary>

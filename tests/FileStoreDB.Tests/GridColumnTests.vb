@@ -35,6 +35,15 @@ Public Class GridColumnTests
     End Function
 
     ''' <summary>
+    ''' The grid's rows sorted by Name, last first, as a click on that header sorts them.
+    ''' </summary>
+    Friend Shared Function SortedByName(ByVal grid As DataGrid) As DataView
+        Dim view As DataView = CType(CType(grid.BindingContext(grid.DataSource, grid.DataMember), CurrencyManager).List, DataView)
+        view.Sort = "Name DESC"
+        Return view
+    End Function
+
+    ''' <summary>
     ''' A left click in the middle of a cell, as the grid gets it from the mouse.
     ''' </summary>
     Private Sub ClickCell(ByVal row As Integer, ByVal column As Integer)
@@ -47,12 +56,12 @@ Public Class GridColumnTests
     End Sub
 
     ''' <summary>
-    ''' The grid sorted by Name, last first, as a click on that header sorts it: b.txt shows
-    ''' first, and its Remove button removes it.
+    ''' With the grid sorted by Name, last first, b.txt shows first, and its Remove button
+    ''' removes it.
     ''' </summary>
     <Fact>
     Public Sub RemoveButtonRemovesThatRow()
-        CType(CType(grid.BindingContext(grid.DataSource, grid.DataMember), CurrencyManager).List, DataView).Sort = "Name DESC"
+        SortedByName(grid)
         ClickCell(0, StyleIndex(grid, " "))
         Assert.Equal(1, FileStoreDB.Main.selectedFilesTable.Rows.Count)
         Assert.Equal("a.txt", FileStoreDB.Main.selectedFilesTable.Rows(0)("Name"))
