@@ -1,6 +1,6 @@
 Option Strict On
 Option Explicit On 
-Imports DataGridColumns
+Imports DrareRen.DataGridColumns
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ProgressBarWindow
     Inherits System.Windows.Forms.Form
