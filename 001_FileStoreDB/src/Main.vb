@@ -256,8 +256,8 @@ Public Class Main
         'Create a DataGridTableStyle
         Try
             resultsGrid.TableStyles.Clear()
-            'Create Gridtimes
-            Dim thisGridtime As Integer = 0
+            'The table column that each block below styles
+            Dim thisColumn As Integer = 0
 
             'Create TableStyle for the selectedFilesTable DataTable
             Dim myGridTableStyle As New DataGridTableStyle
@@ -266,43 +266,43 @@ Public Class Main
 
             ' A hidden column gets no style, so FullName never appears in the grid. The index
             ' still advances, which keeps each later block on its own column.
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
-                gridTextBoxColumn1.HeaderText = selectedFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
+                gridTextBoxColumn1.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
             'Name
-            thisGridtime = thisGridtime + 1
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            thisColumn = thisColumn + 1
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
-                gridTextBoxColumn1.HeaderText = selectedFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
+                gridTextBoxColumn1.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.Width = 330
                 gridTextBoxColumn1.ReadOnly = True
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
             'KeyWords
-            thisGridtime = thisGridtime + 1
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            thisColumn = thisColumn + 1
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.HeaderText = "KeyWords"
                 gridTextBoxColumn1.Width = 330
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
             'Remove Selected Files Button
-            thisGridtime = thisGridtime + 1
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            thisColumn = thisColumn + 1
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                XPButtonColumn.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
-                XPButtonColumn.HeaderText = selectedFilesTable.Columns(thisGridtime).ColumnName
+                XPButtonColumn.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
+                XPButtonColumn.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
                 XPButtonColumn.Width = 50
                 XPButtonColumn.NullText = String.Empty
                 XPButtonColumn.PerpetualText = "Remove"
@@ -310,10 +310,10 @@ Public Class Main
             End If
 
             'Delete Original Files Yes/No
-            thisGridtime = thisGridtime + 1
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            thisColumn = thisColumn + 1
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                deleteCheckBox.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
+                deleteCheckBox.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
                 deleteCheckBox.HeaderText = "Delete Original"
                 deleteCheckBox.Alignment = HorizontalAlignment.Center
                 deleteCheckBox.Width = 85
@@ -322,18 +322,18 @@ Public Class Main
             End If
 
             'Status
-            thisGridtime = thisGridtime + 1
-            If selectedFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            thisColumn = thisColumn + 1
+            If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                statusLabel.MappingName = selectedFilesTable.Columns(thisGridtime).ColumnName
-                statusLabel.HeaderText = selectedFilesTable.Columns(thisGridtime).ColumnName
+                statusLabel.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
+                statusLabel.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
                 statusLabel.Width = 55
                 statusLabel.NullText = String.Empty
                 myGridTableStyle.GridColumnStyles.Add(statusLabel)
             End If
 
             'Update Counter
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
 
             resultsGrid.TableStyles.Add(myGridTableStyle)
 
@@ -347,87 +347,87 @@ Public Class Main
         'Create a DataGridTableStyle
         Try
             foundResultsGrid.TableStyles.Clear()
-            'Create Gridtimes
-            Dim thisGridtime As Integer = 0
+            'The table column that each block below styles
+            Dim thisColumn As Integer = 0
 
             'Create TableStyle for the foundFilesTable DataTable
             Dim myGridTableStyle As New DataGridTableStyle
             myGridTableStyle.MappingName = "foundFilesTable"
 
             'Name
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
-                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
+                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.Width = 330
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'KeyWords
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
-                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
+                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.Width = 330
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'Date Uploaded
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.HeaderText = "Uploaded"
                 gridTextBoxColumn1.Width = 65
                 gridTextBoxColumn1.ReadOnly = True
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'Size
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
-                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
+                gridTextBoxColumn1.HeaderText = foundFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.Width = 40
                 gridTextBoxColumn1.ReadOnly = True
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'RecordNumber
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
                 Dim gridTextBoxColumn1 As New DataGridTextBoxColumn
-                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
+                gridTextBoxColumn1.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
                 gridTextBoxColumn1.HeaderText = "Record #"
                 gridTextBoxColumn1.Width = 55
                 myGridTableStyle.GridColumnStyles.Add(gridTextBoxColumn1)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'Open Files
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                OpenButtonColumn.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
-                OpenButtonColumn.HeaderText = foundFilesTable.Columns(thisGridtime).ColumnName
+                OpenButtonColumn.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
+                OpenButtonColumn.HeaderText = foundFilesTable.Columns(thisColumn).ColumnName
                 OpenButtonColumn.Width = 50
                 OpenButtonColumn.NullText = String.Empty
                 OpenButtonColumn.PerpetualText = "Open"
                 myGridTableStyle.GridColumnStyles.Add(OpenButtonColumn)
             End If
 
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
             'Delete Files
-            If foundFilesTable.Columns(thisGridtime).ColumnMapping = MappingType.Hidden Then
+            If foundFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                deleteButtonColumn.MappingName = foundFilesTable.Columns(thisGridtime).ColumnName
-                deleteButtonColumn.HeaderText = foundFilesTable.Columns(thisGridtime).ColumnName
+                deleteButtonColumn.MappingName = foundFilesTable.Columns(thisColumn).ColumnName
+                deleteButtonColumn.HeaderText = foundFilesTable.Columns(thisColumn).ColumnName
                 deleteButtonColumn.Width = 50
                 deleteButtonColumn.NullText = String.Empty
                 deleteButtonColumn.PerpetualText = "Delete"
@@ -435,7 +435,7 @@ Public Class Main
             End If
 
             'Update Counter
-            thisGridtime = thisGridtime + 1
+            thisColumn = thisColumn + 1
 
             foundResultsGrid.TableStyles.Add(myGridTableStyle)
 
@@ -496,11 +496,9 @@ Public Class Main
         End Try
     End Sub
 
-    Public Sub AutoSizeTable(ByRef tableName As DataTable, ByRef gridName As DataGrid)
+    Public Sub AutoSizeTable(ByRef thisTable As DataTable, ByRef thisGrid As DataGrid)
         'This procedure will automatically resize all visible columns in the designated table
         Try
-            Dim thisTable As DataTable = tableName
-            Dim thisGrid As DataGrid = gridName
             Dim numColsTotal As Integer = CType(thisGrid.DataSource, DataSet).Tables(thisTable.TableName).Columns.Count
             Dim numCol As Integer = 0
             Dim colCount As Integer = 0
@@ -530,7 +528,6 @@ Public Class Main
         '60 is the minimum width of any column.
         Try
             Dim width As Single = 60
-            Dim nwidth As Single
             Dim numRowsTotal As Integer = CType(grid.DataSource, DataSet).Tables(table.TableName).Rows.Count
             Dim strFormat As New StringFormat(StringFormat.GenericTypographic)
             Dim graphics As Graphics = Graphics.FromHwnd(grid.Handle)
@@ -545,8 +542,7 @@ Public Class Main
                     ' 520 pixels once the padding below is added.
                     sz = graphics.MeasureString(grid.Item(row, colu).ToString, grid.Font, 500, strFormat) 'get the height and width of the cell contents.
                     If sz.Width > width Then 'if cell contents width is larger than the width of the column then...
-                        nwidth = sz.Width + 20 'set width of the column equal to the new width plus an extra 20 pixels for spacing.
-                        width = nwidth 'set width = new width
+                        width = sz.Width + 20 'set width of the column equal to the new width plus an extra 20 pixels for spacing.
                     End If
                 End If
             Next
@@ -649,7 +645,7 @@ Public Class Main
         Dim fs As System.IO.FileStream
         ' 1 means success and 0 failure. The Catch sets 0 and Finally always returns the value, so
         ' the caller gets a result instead of an exception.
-        Dim Upload As Object = 1
+        Dim Result As Object = 1
         ' The server is the FileStore named instance on this machine, taken from
         ' SystemInformation.ComputerName. Opening the connection waits the default 15 seconds.
         conn.ConnectionString = "Integrated security=false;Persist Security Info=False;Initial Catalog=FileStore;User ID=FileStore;password=YOUR_DB_PASSWORD;server=" & ComputerName & "\FileStore"
@@ -689,7 +685,7 @@ Public Class Main
             progress.OnWindowThread(AddressOf progress.StopTimer)
             progress.OnWindowThread(Sub() progress.TopMost = False)
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
-            Upload = 0
+            Result = 0
         Finally
             If fs IsNot Nothing Then fs.Close()
             progress.OnWindowThread(AddressOf progress.StopTimer)
@@ -698,7 +694,7 @@ Public Class Main
                 conn.Dispose()
             End If
             sql.Dispose()
-            insertDocument = Upload
+            insertDocument = Result
         End Try
     End Function
 
@@ -793,7 +789,6 @@ Public Class Main
 
             While i < size
                 If Trim(strArr(i).ToString) <> "" Then
-                    Dim searchString As String = strArr(i).ToString
                     Dim conn As New SqlClient.SqlConnection
                     Dim sql As New SqlClient.SqlCommand
                     Dim dr As SqlClient.SqlDataReader
@@ -933,7 +928,7 @@ Public Class Main
         End Try
     End Sub
 
-    Private Function deleteDocument(ByVal selectedFile As String) As Object
+    Private Function deleteDocument(ByVal RecordNumber As String) As Object
         Dim Result As Object = 1
         Dim conn As New SqlClient.SqlConnection
         Dim sql As New SqlClient.SqlCommand
@@ -947,7 +942,7 @@ Public Class Main
             sql.CommandType = CommandType.StoredProcedure
             sql.CommandText = "deleteDocument"
             sql.Parameters.Add("@RecordNumber", SqlDbType.NVarChar)
-            sql.Parameters("@RecordNumber").Value = selectedFile
+            sql.Parameters("@RecordNumber").Value = RecordNumber
             ' Any rows the procedure returns are not read; the reader is only closed in Finally.
             dr = sql.ExecuteReader(CommandBehavior.SingleResult)
         Catch ex As Exception
@@ -1158,7 +1153,6 @@ Public Class Main
                             MainForm.Invoke(New System.Windows.Forms.MethodInvoker(Sub() r("Status") = "Failure"))
                             failureFlag = 1
                         End If
-                        Dim n As String = r("deleteCheckBox").ToString
                         ' Only a file that is stored is deleted. The column is String, so only the
                         ' text "True" deletes the original. getFiles stores "True", and the Boolean
                         ' True stored by addToselectedFilesTable is held as that same text.
