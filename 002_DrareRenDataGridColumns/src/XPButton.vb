@@ -383,11 +383,11 @@ Public Class XPButton
                 If (state = States.MouseOn) Or Focused Then
                     e.Graphics.DrawImage(Image, ImageX, ImageY)
                 Else
-                    Dim Atributes As New ImageAttributes
-                    Atributes.SetGamma(0.6)
-                    Dim _rectangle02 As New Rectangle(ImageX, ImageY, Image.Width, Image.Height)
-                    e.Graphics.DrawImage(_Image, _rectangle02, 0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel, Atributes)
-                    Atributes.Dispose()
+                    Dim attributes As New ImageAttributes
+                    attributes.SetGamma(0.6)
+                    Dim imageBounds As New Rectangle(ImageX, ImageY, Image.Width, Image.Height)
+                    e.Graphics.DrawImage(_Image, imageBounds, 0, 0, Image.Width, Image.Height, GraphicsUnit.Pixel, attributes)
+                    attributes.Dispose()
                 End If
             End If
             e.Graphics.DrawString(Text, Font, SystemBrushes.ControlText, TextLocation.X, TextLocation.Y)
@@ -425,25 +425,24 @@ Public Class XPButton
         arrBorder(7) = New Rectangle(w - 3, h - 4, 2, 2)
         ' This 12-point outline trims one pixel from each corner. The control's Region clips all
         ' painting and mouse hits to this shape.
-        Dim _pointArray00(11) As Point
-        _pointArray00(0) = New Point(1, 0)
-        _pointArray00(1) = New Point(w - 1, 0)
-        _pointArray00(2) = New Point(w - 1, 1)
-        _pointArray00(3) = New Point(w, 1)
-        _pointArray00(4) = New Point(w, h - 1)
-        _pointArray00(5) = New Point(w - 1, h - 1)
-        _pointArray00(6) = New Point(w - 1, h)
-        _pointArray00(7) = New Point(1, h)
-        _pointArray00(8) = New Point(1, h - 1)
-        _pointArray00(9) = New Point(0, h - 1)
-        _pointArray00(10) = New Point(0, 1)
-        _pointArray00(11) = New Point(1, 1)
-        Dim _Array00() As Point = _pointArray00
-        Dim _graphicsPath00 As New GraphicsPath
-        _graphicsPath00.AddLines(_Array00)
+        Dim outline(11) As Point
+        outline(0) = New Point(1, 0)
+        outline(1) = New Point(w - 1, 0)
+        outline(2) = New Point(w - 1, 1)
+        outline(3) = New Point(w, 1)
+        outline(4) = New Point(w, h - 1)
+        outline(5) = New Point(w - 1, h - 1)
+        outline(6) = New Point(w - 1, h)
+        outline(7) = New Point(1, h)
+        outline(8) = New Point(1, h - 1)
+        outline(9) = New Point(0, h - 1)
+        outline(10) = New Point(0, 1)
+        outline(11) = New Point(1, 1)
+        Dim path As New GraphicsPath
+        path.AddLines(outline)
         Dim oldRegion As Region = Region
-        Region = New Region(_graphicsPath00)
-        _graphicsPath00.Dispose()
+        Region = New Region(path)
+        path.Dispose()
         If oldRegion IsNot Nothing Then oldRegion.Dispose()
 
         ' This runs on every parent change and every resize, so any BackColor set earlier is
@@ -490,51 +489,49 @@ Public Class XPButton
 
     Private Sub SetColor()
 
-        Dim Width As Integer = Me.Width
-        Dim Height As Integer = Me.Height
-        Dim DataGridCelle As New ColorInterface
+        Dim colors As New ColorInterface
         ReleaseColors()
         ' Each gradient brush is tied to the rectangle it is created with. The 2-pixel insets keep
         ' the fills inside the 1-pixel border lines.
-        BorderBrush00 = DataGridCelle.Brush00(New Rectangle(0, 0, Width, Height))
-        BorderBrush02 = DataGridCelle.Brush02(New Rectangle(2, 3, Width - 4, Height - 7))
-        BorderBrush03 = DataGridCelle.Brush03(New Rectangle(2, 3, Width - 4, Height - 7))
-        FillBrush01 = DataGridCelle.Brush04()
-        InnerPen06 = DataGridCelle.Pen06()
-        InnerPen07 = DataGridCelle.Pen07()
-        InnerPen08 = DataGridCelle.Pen08()
-        InnerPen09 = DataGridCelle.Pen09()
-        InnerPen10 = DataGridCelle.Pen10()
-        InnerPen11 = DataGridCelle.Pen11()
-        InnerPen12 = DataGridCelle.Pen12()
-        InnerPen13 = DataGridCelle.Pen13()
-        InnerPen14 = DataGridCelle.Pen14()
-        InnerPen15 = DataGridCelle.Pen15()
-        InnerPen16 = DataGridCelle.Pen16()
+        BorderBrush00 = colors.Brush00(New Rectangle(0, 0, Width, Height))
+        BorderBrush02 = colors.Brush02(New Rectangle(2, 3, Width - 4, Height - 7))
+        BorderBrush03 = colors.Brush03(New Rectangle(2, 3, Width - 4, Height - 7))
+        FillBrush01 = colors.Brush04()
+        InnerPen06 = colors.Pen06()
+        InnerPen07 = colors.Pen07()
+        InnerPen08 = colors.Pen08()
+        InnerPen09 = colors.Pen09()
+        InnerPen10 = colors.Pen10()
+        InnerPen11 = colors.Pen11()
+        InnerPen12 = colors.Pen12()
+        InnerPen13 = colors.Pen13()
+        InnerPen14 = colors.Pen14()
+        InnerPen15 = colors.Pen15()
+        InnerPen16 = colors.Pen16()
 
-        FillBrush02 = DataGridCelle._Brush01()
-        FillBrush03 = DataGridCelle._Brush02()
-
-
-        InnerPen03 = DataGridCelle._Pen01()
-        InnerPen04 = DataGridCelle._Pen02()
+        FillBrush02 = colors._Brush01()
+        FillBrush03 = colors._Brush02()
 
 
-        BorderBrush01 = DataGridCelle.Brush01(New Rectangle(2, 2, Width - 5, Height - 7))
-        BorderBrush05 = DataGridCelle.Brush05(New Rectangle(2, 2, Width - 5, Height - 7))
+        InnerPen03 = colors._Pen01()
+        InnerPen04 = colors._Pen02()
 
 
-        OuterPen01 = DataGridCelle.Pen01()
-        OuterPen02 = DataGridCelle.Pen02()
-        OuterPen03 = DataGridCelle.Pen03()
-        OuterPen04 = DataGridCelle.Pen04(New Rectangle(Width - 3, 4, 1, Height - 5))
-        OuterPen05 = DataGridCelle.Pen05(New Rectangle(Width - 2, 4, 1, Height - 5))
-        InnerPen17 = DataGridCelle.Pen17(New Rectangle(2, 3, Width - 4, Height - 7))
-        InnerPen18 = DataGridCelle.Pen18(New Rectangle(3, 3, Width - 4, Height - 7))
-        InnerPen19 = DataGridCelle.Pen19()
-        InnerPen20 = DataGridCelle.Pen20()
-        InnerPen21 = DataGridCelle.Pen21()
-        InnerPen22 = DataGridCelle.Pen22()
+        BorderBrush01 = colors.Brush01(New Rectangle(2, 2, Width - 5, Height - 7))
+        BorderBrush05 = colors.Brush05(New Rectangle(2, 2, Width - 5, Height - 7))
+
+
+        OuterPen01 = colors.Pen01()
+        OuterPen02 = colors.Pen02()
+        OuterPen03 = colors.Pen03()
+        OuterPen04 = colors.Pen04(New Rectangle(Width - 3, 4, 1, Height - 5))
+        OuterPen05 = colors.Pen05(New Rectangle(Width - 2, 4, 1, Height - 5))
+        InnerPen17 = colors.Pen17(New Rectangle(2, 3, Width - 4, Height - 7))
+        InnerPen18 = colors.Pen18(New Rectangle(3, 3, Width - 4, Height - 7))
+        InnerPen19 = colors.Pen19()
+        InnerPen20 = colors.Pen20()
+        InnerPen21 = colors.Pen21()
+        InnerPen22 = colors.Pen22()
     End Sub
     Public Property DialogResult() As DialogResult Implements IButtonControl.DialogResult
         Get
