@@ -150,8 +150,8 @@ Public Class frmFind
         Try
             ' An empty argument only refills the drop-down from the stored list without adding a
             ' term.
-            frmFind_fl("") 'add in list
-            frmFindReplace_fl("")
+            fillFindList("") 'add in list
+            fillReplaceList("")
             cbxFind.Text = mFindString
             cbxReplace.Text = mFindReplaceString
             chbMatch.Checked = mFindCase
@@ -203,11 +203,11 @@ Public Class frmFind
                 ' one is added on a later change. The found flag is cleared because the search
                 ' term is new.
                 If mFindString <> cbxFind.Text Then
-                    frmFind_fl(mFindString) : mFindFound = False
+                    fillFindList(mFindString) : mFindFound = False
                 End If
                 mFindString = cbxFind.Text
                 If mFindReplaceString <> cbxReplace.Text Then
-                    frmFindReplace_fl(mFindReplaceString)
+                    fillReplaceList(mFindReplaceString)
                 End If
                 mFindReplaceString = cbxReplace.Text
                 ' The position is returned through FindTop_ and FindLeft_ and applied again on
@@ -234,11 +234,11 @@ Public Class frmFind
             ' Same steps as Replace, except for the mode returned.
             mFindMode = 2
             If mFindString <> cbxFind.Text Then
-                frmFind_fl(mFindString) : mFindFound = False
+                fillFindList(mFindString) : mFindFound = False
             End If
             mFindString = cbxFind.Text
             If mFindReplaceString <> cbxReplace.Text Then
-                frmFindReplace_fl(mFindReplaceString)
+                fillReplaceList(mFindReplaceString)
             End If
             mFindReplaceString = cbxReplace.Text
             mFindTop = Me.Top
@@ -259,7 +259,7 @@ Public Class frmFind
             ' with a plain find.
             mFindMode = 0 'reset
             If mFindString <> cbxFind.Text Then
-                frmFind_fl(mFindString) : mFindFound = False
+                fillFindList(mFindString) : mFindFound = False
             End If
             mFindString = cbxFind.Text
             mFindTop = Me.Top
@@ -311,15 +311,15 @@ Public Class frmFind
 
 #Region " Procedures "
 
-    Private Function frmFind_fl(Optional ByVal StrAdd As String = "") As Object
+    Private Sub fillFindList(Optional ByVal StrAdd As String = "")
         Try
-            Dim FindItem As Boolean = False
+            Dim isListed As Boolean = False
             If StrAdd <> String.Empty Then
                 ' Entries are stored newest first, each followed by the three-character separator
                 ' " ^" & Chr(28). A term already present as a whole entry is not added again, and
                 ' the list is not resaved.
-                FindItem = InStr(Chr(28) & mFindList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
-                If FindItem = False Then
+                isListed = InStr(Chr(28) & mFindList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
+                If isListed = False Then
                     mFindList = StrAdd & " ^" & Chr(28) & mFindList
                     Dim pos As Integer = -2
                     Dim count As Integer = 1
@@ -345,27 +345,27 @@ Public Class frmFind
             ' characters past the previous separator. For "ab ^"+Chr(28)+"cd ^"+Chr(28) the items
             ' are "ab" (1 to 2) and "cd" (6 to 7). Text after the last separator is not listed,
             ' and an empty setting adds no items.
-            Dim SN1 As Integer = -2
-            Dim SN2 As Integer
+            Dim separatorPos As Integer = -2
+            Dim entryStart As Integer
             Do While True
-                SN2 = SN1 + 3
-                SN1 = InStr(SN2, mFindList, " ^" & Chr(28))
-                If SN1 = 0 Then
+                entryStart = separatorPos + 3
+                separatorPos = InStr(entryStart, mFindList, " ^" & Chr(28))
+                If separatorPos = 0 Then
                     Exit Do
                 End If
-                cbxFind.Items.Add(Mid(mFindList, SN2, SN1 - SN2))
+                cbxFind.Items.Add(Mid(mFindList, entryStart, separatorPos - entryStart))
             Loop
             cbxFind.EndUpdate()
         Catch ex As Exception
         End Try
-    End Function
+    End Sub
 
-    Private Function frmFindReplace_fl(Optional ByVal StrAdd As String = "") As Object
+    Private Sub fillReplaceList(Optional ByVal StrAdd As String = "")
         Try
-            Dim FindItem As Boolean = False
+            Dim isListed As Boolean = False
             If StrAdd <> String.Empty Then
-                FindItem = InStr(Chr(28) & mFindReplaceList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
-                If FindItem = False Then
+                isListed = InStr(Chr(28) & mFindReplaceList, Chr(28) & StrAdd & " ^" & Chr(28)) > 0
+                If isListed = False Then
                     mFindReplaceList = StrAdd & " ^" & Chr(28) & mFindReplaceList
                     Dim pos As Integer = -2
                     Dim count As Integer = 1
@@ -382,20 +382,20 @@ Public Class frmFind
             End If
             cbxReplace.Items.Clear()  'List
             cbxReplace.BeginUpdate()
-            Dim SN1 As Integer = -2
-            Dim SN2 As Integer
+            Dim separatorPos As Integer = -2
+            Dim entryStart As Integer
             Do While True
-                SN2 = SN1 + 3
-                SN1 = InStr(SN2, mFindReplaceList, " ^" & Chr(28))
-                If SN1 = 0 Then
+                entryStart = separatorPos + 3
+                separatorPos = InStr(entryStart, mFindReplaceList, " ^" & Chr(28))
+                If separatorPos = 0 Then
                     Exit Do
                 End If
-                cbxReplace.Items.Add(Mid(mFindReplaceList, SN2, SN1 - SN2))
+                cbxReplace.Items.Add(Mid(mFindReplaceList, entryStart, separatorPos - entryStart))
             Loop
             cbxReplace.EndUpdate()
         Catch ex As Exception
         End Try
-    End Function
+    End Sub
 #End Region
 
 End Class
