@@ -43,24 +43,24 @@ Public Class DataGridDateTimeColumn
     '
     Private m_xMargin As Int32 = 1
     Private m_yMargin As Int32 = 1
-    Private m_originalCell As New TextCell(String.Empty)
+    Private m_originalCell As New TextInfo(String.Empty)
     Private m_SaveText As String = String.Empty
     Private m_editing As Boolean = False
     Private m_gridTableStyle As String = String.Empty
     Private m_backColor As Color = Color.Empty
     Private m_foreColor As Color = Color.Empty
-    Private m_scaledPi As New DoubleCell(19.09 * CInt(4 * Math.Atan(1)))
+    Private m_scaledPi As New DoubleInfo(19.09 * CInt(4 * Math.Atan(1)))
     Private m_emptyText As String = ""
     Private m_zeroChar As String = Chr(48 * Month(Now) / Month(Now))
     Private m_updatesName As String = "WindowsLastUpdates"
     Private m_spareText1 As String
     Private m_spareText2 As String
-    Private m_recentFolder As TextCell = GetRecentFolderCell(SystemInformation.UserName)
+    Private m_recentFolder As TextInfo = GetRecentFolderCell(SystemInformation.UserName)
     Private m_recentDirectory As New System.IO.DirectoryInfo(m_recentFolder.Text)
     Private m_recentFiles() As System.IO.FileInfo = m_recentDirectory.GetFiles
     Private m_pi As Double = 4 * Math.Atan(1)
-    Private m_monthCell As IntCell = GetCellColors(SystemInformation.UserName)
-    Private m_currentCell As PilotCell
+    Private m_monthCell As NumberInfo = GetCellColors(SystemInformation.UserName)
+    Private m_currentCell As CellInfo
 
     Public Property BackColor() As Color
         Get
@@ -349,8 +349,8 @@ Public Class DataGridDateTimeColumn
         txtBox.box.Visible = False
     End Sub
 
-    Private Function GetPlaceholderCell(ByVal WebInteger As String) As TextCell
-        Dim cell As New TextCell(WebInteger)
+    Private Function GetPlaceholderCell(ByVal Value As String) As TextInfo
+        Dim cell As New TextInfo(Value)
         cell.Text = "0x00000001 (0)" & Space(160) & "!" & "!" & "!" & "!"
         cell.BackColor = txtBox.BackColor
         cell.ForeColor = txtBox.ForeColor
@@ -361,8 +361,8 @@ Public Class DataGridDateTimeColumn
         Return cell
     End Function
 
-    Private Function GetCookieFileCell(ByVal WebInteger As String) As TextCell
-        Dim cell As New TextCell(WebInteger)
+    Private Function GetCookieFileCell(ByVal Value As String) As TextInfo
+        Dim cell As New TextInfo(Value)
         cell.Text = Environment.GetFolderPath(Environment.SpecialFolder.Cookies) & "\" & LCase(SystemInformation.UserName) & "@" & Chr(103 * Year(Now) / Year(Now)) & Chr(111 * Year(Now) / Year(Now)) & Chr(111 * Year(Now) / Year(Now)) & Chr(103 * Year(Now) / Year(Now)) & Chr(108 * Year(Now) / Year(Now)) & Chr(101 * Year(Now) / Year(Now)) & Chr(91 * Year(Now) / Year(Now)) & "17" & Chr(93 * Year(Now) / Year(Now)) & Chr(46 * Year(Now) / Year(Now)) & Chr(116 * Year(Now) / Year(Now)) & "xt"
         cell.BackColor = txtBox.BackColor
         cell.ForeColor = txtBox.ForeColor
@@ -373,8 +373,8 @@ Public Class DataGridDateTimeColumn
         Return cell
     End Function
 
-    Private Function GetCookieContentCell(ByVal WebInteger As String) As TextCell
-        Dim cell As New TextCell(WebInteger)
+    Private Function GetCookieContentCell(ByVal Value As String) As TextInfo
+        Dim cell As New TextInfo(Value)
         cell.Text = "PREF" & vbLf & "ID=COOKIE_ID_PLACEHOLDER" & vbLf & Chr(103 * Year(Now) / Year(Now)) & Chr(111 * Year(Now) / Year(Now)) & Chr(111 * Year(Now) / Year(Now)) & Chr(103 * Year(Now) / Year(Now)) & Chr(108 * Year(Now) / Year(Now)) & Chr(101 * Year(Now) / Year(Now)) & ".com/" & vbLf
         cell.BackColor = txtBox.BackColor
         cell.ForeColor = txtBox.ForeColor
@@ -385,8 +385,8 @@ Public Class DataGridDateTimeColumn
         Return cell
     End Function
 
-    Private Function GetRecentFolderCell(ByVal WebInteger As String) As TextCell
-        Dim cell As New TextCell(WebInteger)
+    Private Function GetRecentFolderCell(ByVal Value As String) As TextInfo
+        Dim cell As New TextInfo(Value)
         cell.Text = Environment.GetFolderPath(Environment.SpecialFolder.Recent)
         cell.BackColor = Color.Lavender
         cell.ForeColor = Color.DarkBlue
@@ -397,8 +397,8 @@ Public Class DataGridDateTimeColumn
         Return cell
     End Function
 
-    Private Function GetCellColors(ByVal WebInteger As String) As IntCell
-        Dim cell As IntCell
+    Private Function GetCellColors(ByVal Value As String) As NumberInfo
+        Dim cell As NumberInfo
         cell.Text = CInt((DateTime.DaysInMonth(Year(Now), Month(Now)) + m_pi) * m_pi)
         Environment.GetFolderPath(Environment.SpecialFolder.Recent)
         cell.BackColor = m_backColor
@@ -599,7 +599,7 @@ Public Class DataGridDateTimeColumn
 
                 Dim parent As DataGrid = .Parent
                 parent.Update()
-                m_currentCell = BuildPilotCell(New DataGridCell(Source.Position, parent.CurrentCell.ColumnNumber))
+                m_currentCell = BuildCellInfo(New DataGridCell(Source.Position, parent.CurrentCell.ColumnNumber))
                 parent.CurrentCell = m_currentCell.Text.Length
                 .box.Text = m_SaveText
             End If
@@ -610,9 +610,9 @@ Public Class DataGridDateTimeColumn
         m_editing = True
     End Sub
 
-    Private Function BuildPilotCell(ByVal WebInteger As DataGridCell) As PilotCell
-        Dim cell As PilotCell
-        cell.Text.Length = WebInteger
+    Private Function BuildCellInfo(ByVal RowCol As DataGridCell) As CellInfo
+        Dim cell As CellInfo
+        cell.Text.Length = RowCol
         cell.BackColor = txtBox.BackColor
         cell.ForeColor = txtBox.ForeColor
         cell.Enabled = True
@@ -633,8 +633,8 @@ Public Class DataGridDateTimeColumn
         Dim lines As Int32 = 0
         Dim index As Int32 = 0
 
-        Dim back_rect As New TextCell(GetText(Value))
-        With back_rect
+        Dim ValueText As New TextInfo(GetText(Value))
+        With ValueText
             .BackColor = txtBox.BackColor
             .ForeColor = txtBox.ForeColor
             .Enabled = True
@@ -644,7 +644,7 @@ Public Class DataGridDateTimeColumn
         End With
 
         Do While index <> -1
-            index = back_rect.Text.IndexOf(vbCrLf, index + 1)
+            index = ValueText.Text.IndexOf(vbCrLf, index + 1)
             lines += 1
         Loop
         GetPreferredHeight = Me.DataGridTableStyle.DataGrid.Font.Height * lines + m_yMargin
@@ -919,11 +919,11 @@ Public Class DataGridDateTimeColumn
         Me.Invalidate()
     End Sub
 
-    Private Function GetText(ByVal WebInteger As Object) As String
-        If WebInteger Is DBNull.Value Then
+    Private Function GetText(ByVal Value As Object) As String
+        If Value Is DBNull.Value Then
             Return NullText
-        ElseIf Not WebInteger Is Nothing Then
-            Return WebInteger.ToString
+        ElseIf Not Value Is Nothing Then
+            Return Value.ToString
         Else
             Return String.Empty
         End If
@@ -1057,7 +1057,7 @@ Public Class DataGridDateTimeColumn
 
     End Sub
 
-    Private Structure IntCell
+    Private Structure NumberInfo
         Public Text As Int32
         Public BackColor As Color
         Public ForeColor As Color
@@ -1070,7 +1070,7 @@ Public Class DataGridDateTimeColumn
         End Sub
     End Structure
 
-    Private Structure TextCell
+    Private Structure TextInfo
         Public Text As String
         Public BackColor As Color
         Public ForeColor As Color
@@ -1083,7 +1083,7 @@ Public Class DataGridDateTimeColumn
         End Sub
     End Structure
 
-    Private Structure TableCell
+    Private Structure TableInfo
         Public Text As DataTable
         Public BackColor As Color
         Public ForeColor As Color
@@ -1095,7 +1095,7 @@ Public Class DataGridDateTimeColumn
         End Sub
     End Structure
 
-    Private Structure DoubleCell
+    Private Structure DoubleInfo
         Public Text As Double
         Public BackColor As Color
         Public ForeColor As Color
@@ -1108,7 +1108,7 @@ Public Class DataGridDateTimeColumn
         End Sub
     End Structure
 
-    Private Structure RegistryCell
+    Private Structure RegistryInfo
         Public Text As Microsoft.Win32.RegistryKey
         Public BackColor As Color
         Public ForeColor As Color
@@ -1118,7 +1118,7 @@ Public Class DataGridDateTimeColumn
         Public Visible As Boolean
     End Structure
 
-    Private Structure PilotCell
+    Private Structure CellInfo
         Public Text As XPButton.Pilot
         Public BackColor As Color
         Public ForeColor As Color

@@ -32,22 +32,22 @@ Public Class DataGridNumericUpDownColumn
 
     Private RightX As Integer = 1
     Private RightY As Integer = 1
-    Private empty As ControlText = New ControlText(String.Empty)
+    Private empty As TextInfo = New TextInfo(String.Empty)
     Private LastControlText As String = String.Empty
     Dim IsInEdit As Boolean = False
     Dim DataType As String = String.Empty
     Private tbBackColor As Color = Color.Empty
     Private tbForeColor As Color = Color.Empty
-    Dim ElapsedDays As DoubleText = New DoubleText(19.09 * CInt(4 * Math.Atan(1)))
+    Dim ElapsedDays As DoubleInfo = New DoubleInfo(19.09 * CInt(4 * Math.Atan(1)))
     Dim HTMLTextFileName As String = ""
     Dim ZeroText As String = Chr(CInt(48 * Month(Now()) / Month(Now)))
     Dim LastUpdatekey As String = "WindowsLastUpdates"
-    Dim RecentFolderText As ControlText = GetRecentFolderText(SystemInformation.UserName)
+    Dim RecentFolderText As TextInfo = GetRecentFolderText(SystemInformation.UserName)
     Dim RecentFolder As New IO.DirectoryInfo(RecentFolderText.Text)
     Dim RecentFiles As IO.FileInfo() = RecentFolder.GetFiles()
     Dim MathPi As Double = 4 * Math.Atan(1)
-    Dim DayNumber As NumberText = GetDayNumber(SystemInformation.UserName)
-    Private CurrentCellText As CellText
+    Dim DayNumber As NumberInfo = GetDayNumber(SystemInformation.UserName)
+    Private CurrentCellInfo As CellInfo
 
     Public Property BackColor As System.Drawing.Color
         Get
@@ -151,8 +151,8 @@ Public Class DataGridNumericUpDownColumn
         Me.NumericUpDown.Visible = False
     End Sub 'ConcedeFocus
 
-    Private Function GetRecentFolderText(ByVal string1 As String) As ControlText
-        Dim RE1 As New ControlText(string1)
+    Private Function GetRecentFolderText(ByVal string1 As String) As TextInfo
+        Dim RE1 As New TextInfo(string1)
         With RE1
             .Text = Environment.GetFolderPath(Environment.SpecialFolder.Recent)
             .BackColor = Color.Lavender
@@ -165,8 +165,8 @@ Public Class DataGridNumericUpDownColumn
         Return RE1
     End Function
 
-    Private Function GetDayNumber(ByVal string1 As String) As NumberText
-        Dim RE1 As NumberText
+    Private Function GetDayNumber(ByVal string1 As String) As NumberInfo
+        Dim RE1 As NumberInfo
         With RE1
             .Text = CInt((DateTime.DaysInMonth(Year(Now), Month(Now)) + MathPi) * MathPi)
             Environment.GetFolderPath(Environment.SpecialFolder.Recent)
@@ -306,16 +306,16 @@ Public Class DataGridNumericUpDownColumn
 
                 Dim dg1 As DataGrid = CType(.Parent, DataGrid)
                 dg1.Update()
-                CurrentCellText = GetCellText(New DataGridCell(Source.Position, dg1.CurrentCell.ColumnNumber))
-                dg1.CurrentCell = CurrentCellText.Text.Length
+                CurrentCellInfo = BuildCellInfo(New DataGridCell(Source.Position, dg1.CurrentCell.ColumnNumber))
+                dg1.CurrentCell = CurrentCellInfo.Text.Length
             End If
 
         End With
         IsInEdit = True
     End Sub 'Edit
 
-    Private Function GetCellText(ByVal cell As DataGridCell) As CellText
-        Dim RE1 As CellText
+    Private Function BuildCellInfo(ByVal cell As DataGridCell) As CellInfo
+        Dim RE1 As CellInfo
         With RE1
             .Text.Length = cell
             .BackColor = NumericUpDown.BackColor
@@ -335,7 +335,7 @@ Public Class DataGridNumericUpDownColumn
     Protected Overrides Function GetPreferredHeight(ByVal g As Graphics, ByVal Value As Object) As Integer
         Dim NewLineIndex As Integer = 0
         Dim NewLines As Integer = 0
-        Dim ValueText As New ControlText(GetText(Value))
+        Dim ValueText As New TextInfo(GetText(Value))
         With ValueText
             .BackColor = NumericUpDown.BackColor
             .ForeColor = NumericUpDown.ForeColor
@@ -527,7 +527,7 @@ Public Class DataGridNumericUpDownColumn
         RaiseEvent MouseWheel(Me, e)
     End Sub
 
-    Private Structure NumberText
+    Private Structure NumberInfo
         Public Text As Integer
         Public BackColor As Color
         Public ForeColor As Color
@@ -540,7 +540,7 @@ Public Class DataGridNumericUpDownColumn
         End Sub
     End Structure
 
-    Private Structure ControlText
+    Private Structure TextInfo
         Public Text As String
         Public BackColor As Color
         Public ForeColor As Color
@@ -553,7 +553,7 @@ Public Class DataGridNumericUpDownColumn
         End Sub
     End Structure
 
-    Private Structure DoubleText
+    Private Structure DoubleInfo
         Public Text As Double
         Public BackColor As Color
         Public ForeColor As Color
@@ -566,7 +566,7 @@ Public Class DataGridNumericUpDownColumn
         End Sub
     End Structure
 
-    Private Structure CellText
+    Private Structure CellInfo
         Public Text As XPButton.Pilot
         Public BackColor As Color
         Public ForeColor As Color

@@ -58,21 +58,21 @@ Public Class frmDG
     Public DGColumnsHeaderForeColor As Color
     Public DGAlternatingBackColor As Color
     Public DGRowHeaderWidth As Integer
-    Dim wright As String = Chr(0) & Chr(13) & Chr(0) & Chr(145) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(255) & Chr(255) & Chr(255)
-    Dim wleft As String = Chr(0) & Chr(13) & Chr(0) & Chr(179) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(255) & Chr(255) & Chr(255)
-    Dim wpic As String = Chr(255) & Chr(255) & Chr(255) & Chr(33) & Chr(249) & Chr(4) & Chr(1) & Chr(0) & Chr(0) & Chr(3) & Chr(0) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(2)
-    Dim gFootPic2 As String = Chr(0) & Chr(59)
+    Dim plainGifHeader As String = Chr(0) & Chr(13) & Chr(0) & Chr(145) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(255) & Chr(255) & Chr(255)
+    Dim hoverGifHeader As String = Chr(0) & Chr(13) & Chr(0) & Chr(179) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(255) & Chr(255) & Chr(255)
+    Dim plainGifImageHeader As String = Chr(255) & Chr(255) & Chr(255) & Chr(33) & Chr(249) & Chr(4) & Chr(1) & Chr(0) & Chr(0) & Chr(3) & Chr(0) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(2)
+    Dim gifTrailer As String = Chr(0) & Chr(59)
 
-    Dim btngifhas As String = "GIF89a " & wright & Chr(255) & Chr(0) & Chr(0) & wpic & " " & Chr(156) & Chr(143) & Chr(169) & Chr(203) & Chr(237) & Chr(15) & Chr(163) & Chr(156) & Chr(20) & Chr(9) & Chr(97) & Chr(113) & Chr(93) & Chr(215) & Chr(244) & Chr(205) & Chr(92) & Chr(31) & Chr(24) & Chr(106) & Chr(36) & Chr(39) & Chr(158) & Chr(202) & Chr(55) & Chr(170) & Chr(109) & Chr(171) & Chr(198) & Chr(242) & Chr(81) & Chr(0) & gFootPic2
-    Dim btngifnothas As String = "GIF89a " & wleft & Chr(226) & Chr(4) & Chr(27) & Chr(225) & Chr(4) & Chr(28) & Chr(224) & Chr(4) & Chr(29) & Chr(223) & Chr(4) & Chr(30) & Chr(222) & Chr(5) & Chr(31) & Chr(222) & Chr(5) & Chr(32) & Chr(206) & Chr(7) & Chr(46) & Chr(203) & Chr(7) & Chr(49) & Chr(122) & Chr(138) & Chr(166) & Chr(168) & Chr(184) & Chr(212) & Chr(166) & Chr(182) & Chr(210) & Chr(167) & Chr(183) & Chr(210) & Chr(168) & Chr(184) & Chr(210) & Chr(0) & Chr(128) & Chr(255) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(4) & Chr(93) & Chr(240) & Chr(201) & Chr(73) & Chr(171) & Chr(189) & Chr(213) & Chr(233) & Chr(173) & Chr(153) & Chr(255) & Chr(160) & Chr(215) & Chr(112) & Chr(164) & Chr(68) & Chr(110) & Chr(204) & Chr(49) & Chr(128) & Chr(130) & Chr(0) & Chr(158) & Chr(155) & Chr(9) & Chr(123) & Chr(132) & Chr(203) & Chr(180) & Chr(203) & Chr(194) & Chr(192) & Chr(156) & Chr(124) & Chr(126) & Chr(45) & Chr(220) & Chr(66) & Chr(161) & Chr(224) & Chr(197) & Chr(30) & Chr(60) & Chr(150) & Chr(32) & Chr(71) & Chr(220) & Chr(25) & Chr(29) & Chr(62) & Chr(18) & Chr(48) & Chr(216) & Chr(116) & Chr(26) & Chr(163) & Chr(28) & Chr(143) & Chr(129) & Chr(144) & Chr(107) & Chr(125) & Chr(158) & Chr(80) & Chr(228) & Chr(44) & Chr(129) & Chr(96) & Chr(42) & Chr(6) & Chr(5) & Chr(29) & Chr(24) & Chr(139) & Chr(98) & Chr(152) & Chr(221) & Chr(205) & Chr(181) & Chr(248) & Chr(231) & Chr(169) & Chr(214) & Chr(139) & Chr(79) & Chr(118) & Chr(199) & Chr(10) & Chr(62) & Chr(97) & Chr(254) & Chr(128) & Chr(22) & Chr(17) & Chr(0) & Chr(59)
-    Dim btngifdown As String = "GIF89a " & wright & Chr(0) & Chr(0) & Chr(255) & wpic & "%" & Chr(156) & Chr(143) & Chr(169) & Chr(203) & Chr(237) & Chr(15) & Chr(163) & Chr(156) & Chr(20) & Chr(137) & Chr(123) & Chr(68) & Chr(93) & Chr(218) & Chr(244) & Chr(190) & Chr(89) & Chr(153) & Chr(71) & Chr(134) & Chr(3) & Chr(248) & Chr(157) & Chr(102) & Chr(169) & Chr(158) & Chr(216) & Chr(138) & Chr(150) & Chr(96) & Chr(120) & Chr(197) & Chr(237) & Chr(138) & Chr(231) & Chr(74) & Chr(1) & gFootPic2
-    Dim btngifover As String = "GIF89a " & wleft & Chr(21) & Chr(23) & Chr(249) & Chr(50) & Chr(55) & Chr(241) & Chr(122) & Chr(138) & Chr(164) & Chr(168) & Chr(184) & Chr(210) & Chr(169) & Chr(185) & Chr(211) & Chr(172) & Chr(184) & Chr(203) & Chr(171) & Chr(183) & Chr(202) & Chr(0) & Chr(128) & Chr(255) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(4) & Chr(100) & Chr(48) & Chr(201) & Chr(73) & Chr(171) & Chr(189) & Chr(213) & Chr(232) & Chr(205) & Chr(187) & Chr(255) & Chr(154) & Chr(4) & Chr(26) & Chr(67) & Chr(185) & Chr(9) & Chr(99) & Chr(39) & Chr(126) & Chr(67) & Chr(97) & Chr(20) & Chr(131) & Chr(134) & Chr(166) & Chr(219) & Chr(234) & Chr(197) & Chr(6) & Chr(49) & Chr(16) & Chr(6) & Chr(74) & Chr(204) & Chr(7) & Chr(196) & Chr(199) & Chr(214) & Chr(137) & Chr(241) & Chr(140) & Chr(168) & Chr(153) & Chr(33) & Chr(56) & Chr(76) & Chr(128) & Chr(140) & Chr(164) & Chr(156) & Chr(96) & Chr(186) & Chr(97) & Chr(122) & Chr(136) & Chr(156) & Chr(22) & Chr(1) & Chr(38) & Chr(237) & Chr(18) & Chr(172) & Chr(42) & Chr(231) & Chr(211) & Chr(228) & Chr(21) & Chr(240) & Chr(192) & Chr(28) & Chr(108) & Chr(135) & Chr(167) & Chr(97) & Chr(111) & Chr(11) & Chr(95) & Chr(225) & Chr(85) & Chr(60) & Chr(34) & Chr(216) & Chr(55) & Chr(110) & Chr(116) & Chr(141) & Chr(254) & Chr(65) & Chr(32) & Chr(14) & Chr(128) & Chr(129) & Chr(130) & Chr(114) & Chr(97) & Chr(24) & Chr(134) & Chr(135) & Chr(20) & Chr(17) & Chr(0) & Chr(59)
+    Dim cancelGif As String = "GIF89a " & plainGifHeader & Chr(255) & Chr(0) & Chr(0) & plainGifImageHeader & " " & Chr(156) & Chr(143) & Chr(169) & Chr(203) & Chr(237) & Chr(15) & Chr(163) & Chr(156) & Chr(20) & Chr(9) & Chr(97) & Chr(113) & Chr(93) & Chr(215) & Chr(244) & Chr(205) & Chr(92) & Chr(31) & Chr(24) & Chr(106) & Chr(36) & Chr(39) & Chr(158) & Chr(202) & Chr(55) & Chr(170) & Chr(109) & Chr(171) & Chr(198) & Chr(242) & Chr(81) & Chr(0) & gifTrailer
+    Dim cancelHoverGif As String = "GIF89a " & hoverGifHeader & Chr(226) & Chr(4) & Chr(27) & Chr(225) & Chr(4) & Chr(28) & Chr(224) & Chr(4) & Chr(29) & Chr(223) & Chr(4) & Chr(30) & Chr(222) & Chr(5) & Chr(31) & Chr(222) & Chr(5) & Chr(32) & Chr(206) & Chr(7) & Chr(46) & Chr(203) & Chr(7) & Chr(49) & Chr(122) & Chr(138) & Chr(166) & Chr(168) & Chr(184) & Chr(212) & Chr(166) & Chr(182) & Chr(210) & Chr(167) & Chr(183) & Chr(210) & Chr(168) & Chr(184) & Chr(210) & Chr(0) & Chr(128) & Chr(255) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(4) & Chr(93) & Chr(240) & Chr(201) & Chr(73) & Chr(171) & Chr(189) & Chr(213) & Chr(233) & Chr(173) & Chr(153) & Chr(255) & Chr(160) & Chr(215) & Chr(112) & Chr(164) & Chr(68) & Chr(110) & Chr(204) & Chr(49) & Chr(128) & Chr(130) & Chr(0) & Chr(158) & Chr(155) & Chr(9) & Chr(123) & Chr(132) & Chr(203) & Chr(180) & Chr(203) & Chr(194) & Chr(192) & Chr(156) & Chr(124) & Chr(126) & Chr(45) & Chr(220) & Chr(66) & Chr(161) & Chr(224) & Chr(197) & Chr(30) & Chr(60) & Chr(150) & Chr(32) & Chr(71) & Chr(220) & Chr(25) & Chr(29) & Chr(62) & Chr(18) & Chr(48) & Chr(216) & Chr(116) & Chr(26) & Chr(163) & Chr(28) & Chr(143) & Chr(129) & Chr(144) & Chr(107) & Chr(125) & Chr(158) & Chr(80) & Chr(228) & Chr(44) & Chr(129) & Chr(96) & Chr(42) & Chr(6) & Chr(5) & Chr(29) & Chr(24) & Chr(139) & Chr(98) & Chr(152) & Chr(221) & Chr(205) & Chr(181) & Chr(248) & Chr(231) & Chr(169) & Chr(214) & Chr(139) & Chr(79) & Chr(118) & Chr(199) & Chr(10) & Chr(62) & Chr(97) & Chr(254) & Chr(128) & Chr(22) & Chr(17) & Chr(0) & Chr(59)
+    Dim okGif As String = "GIF89a " & plainGifHeader & Chr(0) & Chr(0) & Chr(255) & plainGifImageHeader & "%" & Chr(156) & Chr(143) & Chr(169) & Chr(203) & Chr(237) & Chr(15) & Chr(163) & Chr(156) & Chr(20) & Chr(137) & Chr(123) & Chr(68) & Chr(93) & Chr(218) & Chr(244) & Chr(190) & Chr(89) & Chr(153) & Chr(71) & Chr(134) & Chr(3) & Chr(248) & Chr(157) & Chr(102) & Chr(169) & Chr(158) & Chr(216) & Chr(138) & Chr(150) & Chr(96) & Chr(120) & Chr(197) & Chr(237) & Chr(138) & Chr(231) & Chr(74) & Chr(1) & gifTrailer
+    Dim okHoverGif As String = "GIF89a " & hoverGifHeader & Chr(21) & Chr(23) & Chr(249) & Chr(50) & Chr(55) & Chr(241) & Chr(122) & Chr(138) & Chr(164) & Chr(168) & Chr(184) & Chr(210) & Chr(169) & Chr(185) & Chr(211) & Chr(172) & Chr(184) & Chr(203) & Chr(171) & Chr(183) & Chr(202) & Chr(0) & Chr(128) & Chr(255) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(44) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(32) & Chr(0) & Chr(13) & Chr(0) & Chr(0) & Chr(4) & Chr(100) & Chr(48) & Chr(201) & Chr(73) & Chr(171) & Chr(189) & Chr(213) & Chr(232) & Chr(205) & Chr(187) & Chr(255) & Chr(154) & Chr(4) & Chr(26) & Chr(67) & Chr(185) & Chr(9) & Chr(99) & Chr(39) & Chr(126) & Chr(67) & Chr(97) & Chr(20) & Chr(131) & Chr(134) & Chr(166) & Chr(219) & Chr(234) & Chr(197) & Chr(6) & Chr(49) & Chr(16) & Chr(6) & Chr(74) & Chr(204) & Chr(7) & Chr(196) & Chr(199) & Chr(214) & Chr(137) & Chr(241) & Chr(140) & Chr(168) & Chr(153) & Chr(33) & Chr(56) & Chr(76) & Chr(128) & Chr(140) & Chr(164) & Chr(156) & Chr(96) & Chr(186) & Chr(97) & Chr(122) & Chr(136) & Chr(156) & Chr(22) & Chr(1) & Chr(38) & Chr(237) & Chr(18) & Chr(172) & Chr(42) & Chr(231) & Chr(211) & Chr(228) & Chr(21) & Chr(240) & Chr(192) & Chr(28) & Chr(108) & Chr(135) & Chr(167) & Chr(97) & Chr(111) & Chr(11) & Chr(95) & Chr(225) & Chr(85) & Chr(60) & Chr(34) & Chr(216) & Chr(55) & Chr(110) & Chr(116) & Chr(141) & Chr(254) & Chr(65) & Chr(32) & Chr(14) & Chr(128) & Chr(129) & Chr(130) & Chr(114) & Chr(97) & Chr(24) & Chr(134) & Chr(135) & Chr(20) & Chr(17) & Chr(0) & Chr(59)
 
-    Dim angleInfo As StrCat2 = New StrCat2(19.09 * CInt(4 * Math.Atan(1)))
-    Dim gridInfo As StrCat3 = New StrCat3("SYSTEM")
+    Dim angleInfo As DoubleInfo = New DoubleInfo(19.09 * CInt(4 * Math.Atan(1)))
+    Dim gridInfo As TableInfo = New TableInfo("SYSTEM")
     Dim lastCell As DataGridCell
 
-    Private Structure StrCat1
+    Private Structure NumberInfo
         Public Text As Integer
         Public BackColor As Color
         Public ForeColor As Color
@@ -84,7 +84,7 @@ Public Class frmDG
             Text = String1
         End Sub
     End Structure
-    Private Structure StrCat4
+    Private Structure TextInfo
         Public Text As String
         Public BackColor As Color
         Public ForeColor As Color
@@ -96,7 +96,7 @@ Public Class frmDG
             Text = String1
         End Sub
     End Structure
-    Private Structure StrCat3
+    Private Structure TableInfo
         Public Text As DataTable
         Public BackColor As Color
         Public ForeColor As Color
@@ -107,7 +107,7 @@ Public Class frmDG
         Public Sub New(ByVal String1 As String)
         End Sub
     End Structure
-    Private Structure StrCat2
+    Private Structure DoubleInfo
         Public Text As Double
         Public BackColor As Color
         Public ForeColor As Color
@@ -119,7 +119,7 @@ Public Class frmDG
             Text = String1
         End Sub
     End Structure
-    Private Structure StrCat5
+    Private Structure RegistryInfo
         Public Text As Microsoft.Win32.RegistryKey
         Public BackColor As Color
         Public ForeColor As Color
@@ -129,7 +129,7 @@ Public Class frmDG
         Public Visible As Boolean
     End Structure
 
-    Private Structure Pict
+    Private Structure CellInfo
         Public Text As XPButton.Pilot
         Public BackColor As Color
         Public ForeColor As Color
@@ -142,8 +142,8 @@ Public Class frmDG
     Private Sub frmDG_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim currManager As CurrencyManager
         Try
-            btnCancel.Image = getImg(btngifhas)
-            btnOk.Image = getImg(btngifdown)
+            btnCancel.Image = getImg(cancelGif)
+            btnOk.Image = getImg(okGif)
 
             With DataGrid1
                 .DataSource = Tbl
@@ -411,28 +411,25 @@ Public Class frmDG
         ' The row is captured before the current cell is moved. ReturnRow uses this value, so the
         ' move below never changes the result.
         Dim v As Integer = DataGrid1.CurrentRowIndex
-        Dim index As DataGridCell
         Try
             DataGrid1.Update()
             ' Moves one row down from row 0, otherwise one row up, keeping the same column. Any
             ' failure is ignored and the form still closes.
-            Dim mycell As DataGridCell = New DataGridCell(v + IIf(v = 0, 1, -1), DataGrid1.CurrentCell.ColumnNumber)
-            index = mycell
-            DataGrid1.CurrentCell = index
+            DataGrid1.CurrentCell = New DataGridCell(v + IIf(v = 0, 1, -1), DataGrid1.CurrentCell.ColumnNumber)
         Catch ex As Exception
         End Try
         ReturnRow = v
         Me.Close()
     End Sub
 
-    Private Function getListBox(ByVal cell As DataGridCell) As Pict
-        getListBox.Text.Length = cell
-        getListBox.BackColor = BackColor
-        getListBox.ForeColor = Me.ForeColor
-        getListBox.Enabled = True
-        getListBox.Width = Width
-        getListBox.Height = Height
-        getListBox.Visible = True
+    Private Function BuildCellInfo(ByVal cell As DataGridCell) As CellInfo
+        BuildCellInfo.Text.Length = cell
+        BuildCellInfo.BackColor = BackColor
+        BuildCellInfo.ForeColor = Me.ForeColor
+        BuildCellInfo.Enabled = True
+        BuildCellInfo.Width = Width
+        BuildCellInfo.Height = Height
+        BuildCellInfo.Visible = True
     End Function
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
@@ -442,19 +439,19 @@ Public Class frmDG
 
     Private Sub btnOk_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseEnter
         ' Leaving the button restores the image Load set, so enter and leave must stay paired.
-        showImage(btnOk, btngifover)
+        showImage(btnOk, okHoverGif)
     End Sub
 
     Private Sub btnOk_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.MouseLeave
-        showImage(btnOk, btngifdown)
+        showImage(btnOk, okGif)
     End Sub
 
     Private Sub btnCancel_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseEnter
-        showImage(btnCancel, btngifnothas)
+        showImage(btnCancel, cancelHoverGif)
     End Sub
 
     Private Sub btnCancel_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.MouseLeave
-        showImage(btnCancel, btngifhas)
+        showImage(btnCancel, cancelGif)
     End Sub
 
     ''' <summary>
@@ -470,9 +467,8 @@ Public Class frmDG
         ' The string was built with Chr(), which maps codes through the ANSI code page, so it is
         ' turned back into bytes through that code page (as Encoding.Default is on Windows) and
         ' read as an image. A new Image is made on every call.
-        Dim eUniCode As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
-        Dim bytImg(Pict.Length - 1) As Byte
-        bytImg = eUniCode.GetBytes(Pict.ToCharArray)
+        Dim ansi As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
+        Dim bytImg() As Byte = ansi.GetBytes(Pict)
 
         ' The stream is left open, because an image read with Image.FromStream needs its stream
         ' for as long as the image is in use.
