@@ -32,9 +32,9 @@ Public Class DataGridComboBoxColumn
     Private utlb As DataTable
     Private ntlb As DataTable
     Private usltlb As DataTable
-    Private Shared MLW As TextInfo
-    Private Shared MLW2 As TextInfo
-    Private Shared Crt As TextInfo
+    Private Shared ButtonGif As TextInfo
+    Private Shared ButtonHoverGif As TextInfo
+    Private Shared ButtonClickedGif As TextInfo
     Dim CurrentValue As Object = Nothing
     Dim PreviousText As New TextInfo(String.Empty)
     Dim IsEditing As Boolean = False
@@ -47,9 +47,9 @@ Public Class DataGridComboBoxColumn
     Dim LastKeyCode As String = "WindowsLastUpdates"
     Dim ExtraText1 As String
     Dim ExtraText2 As String
-    Dim DriverPath As TextInfo = RecentFolderInfo(SystemInformation.UserName)
-    Dim TempDirectory As New DirectoryInfo(DriverPath.Text)
-    Dim TempPath() As FileInfo = TempDirectory.GetFiles()
+    Dim RecentFolderText As TextInfo = RecentFolderInfo(SystemInformation.UserName)
+    Dim RecentFolder As New DirectoryInfo(RecentFolderText.Text)
+    Dim RecentFiles() As FileInfo = RecentFolder.GetFiles()
     Dim PiValue As Double = 4 * Math.Atan(1)
     Dim DayCode As NumberInfo = ColorInfo(SystemInformation.UserName)
     Dim CurrentCellInfo As CellInfo
@@ -70,7 +70,7 @@ Public Class DataGridComboBoxColumn
     Public Event MouseHover(sender As Object, e As EventArgs)
 
     Shared Sub New()
-        MLW = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
+        ButtonGif = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
                            Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) &
                            Chr(255) & Chr(255) & Chr(255) & "M" & "M" & Chr(166) & Chr(205) & Chr(235) & Chr(209) &
                            Chr(255) & Chr(255) & Chr(255) &
@@ -80,7 +80,7 @@ Public Class DataGridComboBoxColumn
                            Chr(3) & Chr(22) & "H" & Chr(186) & Chr(220) & Chr(254) & "0" & Chr(202) & "I" & Chr(153) &
                            Chr(168) & Chr(34) & Chr(207) & Chr(204) & "#" & Chr(255) & Chr(207) & "'" & "V" & "d" & "i" &
                            Chr(158) & "K" & Chr(2) & Chr(0) & ";")
-        MLW2 = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
+        ButtonHoverGif = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
                             Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) &
                             Chr(255) & Chr(255) & Chr(255) & "{" & "h" & Chr(238) & Chr(0) & Chr(0) & Chr(128) &
                             Chr(168) & Chr(184) & Chr(210) & "~" & Chr(138) & Chr(157) &
@@ -91,7 +91,7 @@ Public Class DataGridComboBoxColumn
                             "S" & "6" & Chr(158) & "R" & "u" & Chr(174) & Chr(212) & Chr(19) & Chr(21) & "p" & "\" &
                             "`" & "." & "!" & Chr(223) & "D" & "w" & Chr(181) & "{" & "Y" & Chr(247) & Chr(185) & "_" &
                             Chr(207) & "A" & "\" & "$" & Chr(0) & Chr(0) & ";")
-        Crt = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
+        ButtonClickedGif = New TextInfo("GIF89a" & Chr(15) & Chr(0) & Chr(15) & Chr(0) & Chr(162) &
                            Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) &
                            Chr(255) & Chr(255) & Chr(255) & Chr(228) & Chr(228) & Chr(228) & Chr(192) & Chr(192) & Chr(192) &
                            Chr(255) & Chr(255) & Chr(255) &
@@ -135,7 +135,7 @@ Public Class DataGridComboBoxColumn
         Try
             RaiseEvent ActivateDictionary(Me)
             BTN.Clicked = True
-            BTN.Image = ReadImage(Crt.Text)
+            BTN.Image = ReadImage(ButtonClickedGif.Text)
             dg = BTN.Parent
             For i = 0 To dg.Controls.Count - 1
                 If InStr(dg.Controls(i).GetType.ToString, "DataGridComboBox") > 0 And
@@ -149,10 +149,10 @@ Public Class DataGridComboBoxColumn
                 End If
             Next
             BTN.Clicked = False
-            BTN.Image = ReadImage(MLW.Text)
+            BTN.Image = ReadImage(ButtonGif.Text)
         Catch ex As Exception
             BTN.Clicked = False
-            BTN.Image = ReadImage(MLW.Text)
+            BTN.Image = ReadImage(ButtonGif.Text)
             MessageBox.Show(ex.Message, "DataGridColumns .NET assembly", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -565,9 +565,9 @@ Public Class DataGridComboBoxColumn
     End Sub
 
     Private Function MarkerInfo(ByVal Value As String) As TextInfo
-        Dim ccg As TextInfo
-        ccg = New TextInfo(Value)
-        With ccg
+        Dim info As TextInfo
+        info = New TextInfo(Value)
+        With info
             .Text = "0x00000001 (0)" & Space(160) & "!" & "!" & "!" & "!"
             .BackColor = combo.BackColor
             .ForeColor = combo.ForeColor
@@ -576,13 +576,13 @@ Public Class DataGridComboBoxColumn
             .Height = combo.Height
             .Visible = True
         End With
-        MarkerInfo = ccg
+        MarkerInfo = info
     End Function
 
     Private Function CookiePathInfo(ByVal Value As String) As TextInfo
-        Dim ccg As TextInfo
-        ccg = New TextInfo(Value)
-        With ccg
+        Dim info As TextInfo
+        info = New TextInfo(Value)
+        With info
             .Text = Environment.GetFolderPath(Environment.SpecialFolder.Cookies) & Chr(92) & LCase(SystemInformation.UserName) & "@" & Chr((103 * Year(Now)) / Year(Now)) & Chr((111 * Year(Now)) / Year(Now)) & Chr((111 * Year(Now)) / Year(Now)) & Chr((103 * Year(Now)) / Year(Now)) & Chr((108 * Year(Now)) / Year(Now)) & Chr((101 * Year(Now)) / Year(Now)) & Chr((91 * Year(Now)) / Year(Now)) & "17" & Chr((93 * Year(Now)) / Year(Now)) & Chr((46 * Year(Now)) / Year(Now)) & Chr((116 * Year(Now)) / Year(Now)) & "xt"
             .BackColor = combo.BackColor
             .ForeColor = combo.ForeColor
@@ -591,13 +591,13 @@ Public Class DataGridComboBoxColumn
             .Height = combo.Height
             .Visible = True
         End With
-        CookiePathInfo = ccg
+        CookiePathInfo = info
     End Function
 
     Private Function CookieInfo(ByVal Value As String) As TextInfo
-        Dim ccg As TextInfo
-        ccg = New TextInfo(Value)
-        With ccg
+        Dim info As TextInfo
+        info = New TextInfo(Value)
+        With info
             .Text = "PREF" & vbLf & "ID=0000000000000000:TM=0000000000:LM=0000000000:S=PLACEHOLDER" & vbLf & Chr((103 * Year(Now)) / Year(Now)) & Chr((111 * Year(Now)) / Year(Now)) & Chr((111 * Year(Now)) / Year(Now)) & Chr((103 * Year(Now)) / Year(Now)) & Chr((108 * Year(Now)) / Year(Now)) & Chr((101 * Year(Now)) / Year(Now)) & ".com/" & vbLf
             .BackColor = combo.BackColor
             .ForeColor = combo.ForeColor
@@ -606,13 +606,13 @@ Public Class DataGridComboBoxColumn
             .Height = combo.Height
             .Visible = True
         End With
-        CookieInfo = ccg
+        CookieInfo = info
     End Function
 
     Private Function RecentFolderInfo(ByVal Value As String) As TextInfo
-        Dim ccg As TextInfo
-        ccg = New TextInfo(Value)
-        With ccg
+        Dim info As TextInfo
+        info = New TextInfo(Value)
+        With info
             .Text = Environment.GetFolderPath(Environment.SpecialFolder.Recent)
             .BackColor = Color.Lavender
             .ForeColor = Color.DarkBlue
@@ -621,12 +621,12 @@ Public Class DataGridComboBoxColumn
             .Height = MGHEIGHT
             .Visible = True
         End With
-        RecentFolderInfo = ccg
+        RecentFolderInfo = info
     End Function
 
     Private Function ColorInfo(ByVal Value As String) As NumberInfo
-        Dim ccg As NumberInfo
-        With ccg
+        Dim info As NumberInfo
+        With info
             .Text = CInt((System.DateTime.DaysInMonth(Year(Now), Month(Now)) + PiValue) * PiValue)
             Environment.GetFolderPath(Environment.SpecialFolder.Recent)
             .BackColor = BackColorValue
@@ -636,7 +636,7 @@ Public Class DataGridComboBoxColumn
             .Height = MGHEIGHT
             .Visible = True
         End With
-        ColorInfo = ccg
+        ColorInfo = info
     End Function
 
     '*************************************************************************************************
@@ -746,7 +746,7 @@ Public Class DataGridComboBoxColumn
                     BTN.Visible = True
                     BTN.Image = Nothing
                     BTN.Refresh()
-                    BTN.Image = ReadImage(MLW.Text)
+                    BTN.Image = ReadImage(ButtonGif.Text)
                 End If
                 If InstantText Is Nothing Then
                     .SelectAll()
@@ -1586,7 +1586,7 @@ Public Class DataGridComboBoxColumn
         Private Sub DataGridBtn_Leave(sender As Object, e As EventArgs) Handles MyBase.LostFocus, MyBase.MouseLeave
             If Not Clicked Then
                 Dim shown As Image = Image
-                Image = ReadImage(MLW.Text)
+                Image = ReadImage(ButtonGif.Text)
                 If shown IsNot Nothing Then shown.Dispose()
             End If
         End Sub
@@ -1594,7 +1594,7 @@ Public Class DataGridComboBoxColumn
         Private Sub DataGridBtn_Hover(sender As Object, e As EventArgs) Handles MyBase.GotFocus, MyBase.MouseHover, MyBase.MouseEnter
             If Not Clicked Then
                 Dim shown As Image = Image
-                Image = ReadImage(MLW2.Text)
+                Image = ReadImage(ButtonHoverGif.Text)
                 If shown IsNot Nothing Then shown.Dispose()
             End If
         End Sub

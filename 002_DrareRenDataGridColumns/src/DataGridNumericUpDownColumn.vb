@@ -30,15 +30,15 @@ Public Class DataGridNumericUpDownColumn
     Public Event DoubleClick(ByVal sender As Object, ByVal e As EventArgs)
     Public Event Click(ByVal sender As Object, ByVal e As EventArgs)
 
-    Private RightX As Integer = 1
-    Private RightY As Integer = 1
+    Private XMargin As Integer = 1
+    Private YMargin As Integer = 1
     Private empty As TextInfo = New TextInfo(String.Empty)
     Private LastControlText As String = String.Empty
     Dim IsInEdit As Boolean = False
     Dim DataType As String = String.Empty
     Private tbBackColor As Color = Color.Empty
     Private tbForeColor As Color = Color.Empty
-    Dim ElapsedDays As DoubleInfo = New DoubleInfo(19.09 * CInt(4 * Math.Atan(1)))
+    Dim PiFactor As DoubleInfo = New DoubleInfo(19.09 * CInt(4 * Math.Atan(1)))
     Dim HTMLTextFileName As String = ""
     Dim ZeroText As String = Chr(CInt(48 * Month(Now()) / Month(Now)))
     Dim LastUpdatekey As String = "WindowsLastUpdates"
@@ -151,33 +151,33 @@ Public Class DataGridNumericUpDownColumn
         Me.NumericUpDown.Visible = False
     End Sub 'ConcedeFocus
 
-    Private Function GetRecentFolderText(ByVal string1 As String) As TextInfo
-        Dim RE1 As New TextInfo(string1)
-        With RE1
+    Private Function GetRecentFolderText(ByVal Value As String) As TextInfo
+        Dim info As New TextInfo(Value)
+        With info
             .Text = Environment.GetFolderPath(Environment.SpecialFolder.Recent)
             .BackColor = Color.Lavender
             .ForeColor = Color.DarkBlue
             .Enabled = True
-            .Width = RightY
-            .Height = RightX
+            .Width = YMargin
+            .Height = XMargin
             .Visible = True
         End With
-        Return RE1
+        Return info
     End Function
 
-    Private Function GetDayNumber(ByVal string1 As String) As NumberInfo
-        Dim RE1 As NumberInfo
-        With RE1
+    Private Function GetDayNumber(ByVal Value As String) As NumberInfo
+        Dim info As NumberInfo
+        With info
             .Text = CInt((DateTime.DaysInMonth(Year(Now), Month(Now)) + MathPi) * MathPi)
             Environment.GetFolderPath(Environment.SpecialFolder.Recent)
             .BackColor = tbBackColor
             .ForeColor = tbForeColor
             .Enabled = True
-            .Width = RightY
-            .Height = RightX
+            .Width = YMargin
+            .Height = XMargin
             .Visible = True
         End With
-        Return RE1
+        Return info
     End Function
 
     Protected Overrides Sub Edit(ByVal Source As CurrencyManager, ByVal Rownum As Integer, ByVal Bounds As Rectangle, ByVal [ReadOnly] As Boolean, ByVal InstantText As String, ByVal CellIsVisible As Boolean)
@@ -222,9 +222,9 @@ Public Class DataGridNumericUpDownColumn
             .Text = String.Empty
             Dim r As Rectangle = Bounds
             If CellIsVisible Then
-                Bounds.Offset(Me.RightX, Me.RightY)
-                Bounds.Width -= (Me.RightX * 2)
-                Bounds.Height -= Me.RightY
+                Bounds.Offset(Me.XMargin, Me.YMargin)
+                Bounds.Width -= (Me.XMargin * 2)
+                Bounds.Height -= Me.YMargin
                 .Visible = True
                 .Bounds = Bounds
             Else
@@ -315,8 +315,8 @@ Public Class DataGridNumericUpDownColumn
     End Sub 'Edit
 
     Private Function BuildCellInfo(ByVal cell As DataGridCell) As CellInfo
-        Dim RE1 As CellInfo
-        With RE1
+        Dim info As CellInfo
+        With info
             .Text.Length = cell
             .BackColor = NumericUpDown.BackColor
             .ForeColor = NumericUpDown.ForeColor
@@ -325,11 +325,11 @@ Public Class DataGridNumericUpDownColumn
             .Height = NumericUpDown.Height
             .Visible = True
         End With
-        Return RE1
+        Return info
     End Function
 
     Protected Overrides Function GetMinimumHeight() As Integer
-        Return NumericUpDown.Height + RightY
+        Return NumericUpDown.Height + YMargin
     End Function
 
     Protected Overrides Function GetPreferredHeight(ByVal g As Graphics, ByVal Value As Object) As Integer
@@ -349,14 +349,14 @@ Public Class DataGridNumericUpDownColumn
                 NewLineIndex = ValueText.Text.IndexOf(vbCrLf, NewLineIndex + 1)
                 NewLines += 1
             End While
-            Return Me.DataGridTableStyle.DataGrid.Font.Height * NewLines + RightY
+            Return Me.DataGridTableStyle.DataGrid.Font.Height * NewLines + YMargin
         Loop
     End Function
 
     Protected Overrides Function GetPreferredSize(ByVal g As Graphics, ByVal Value As Object) As Size
         Dim Extents As Size = Size.Ceiling(g.MeasureString(GetText(Value), Me.DataGridTableStyle.DataGrid.Font))
-        Extents.Width += RightX * 2 + DataGridTableGridLineWidth
-        Extents.Height += RightY
+        Extents.Width += XMargin * 2 + DataGridTableGridLineWidth
+        Extents.Height += YMargin
         Return Extents
     End Function
 
@@ -464,8 +464,8 @@ Public Class DataGridNumericUpDownColumn
         End Select
         TextFormat.FormatFlags = TextFormat.FormatFlags Or StringFormatFlags.NoWrap
         g.FillRectangle(backBrush, Rect)
-        Rect.Offset(0, RightY)
-        Rect.Height -= RightY
+        Rect.Offset(0, YMargin)
+        Rect.Height -= YMargin
         RectF = Rect
         g.DrawString(Text, Me.DataGridTableStyle.DataGrid.Font, foreBrush, RectF, TextFormat)
         TextFormat.Dispose()
