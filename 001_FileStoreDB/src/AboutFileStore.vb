@@ -1,6 +1,3 @@
-Imports System.Text
-
-
 Public Class AboutFileStore
 
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
@@ -19,13 +16,10 @@ Public Class AboutFileStore
 
     Private Sub EmailButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EmailButton.Click
 
-        Dim sb As StringBuilder = New StringBuilder()
-        sb.Append("mailto:techsupport@jalvivo.com")
-
         Dim myProcess As System.Diagnostics.Process = _
             New System.Diagnostics.Process()
 
-        myProcess.StartInfo.FileName = sb.ToString()
+        myProcess.StartInfo.FileName = "mailto:techsupport@jalvivo.com"
         ' Shell execution hands the mailto address to the default mail client, and it requires
         ' output redirection to stay off.
         myProcess.StartInfo.UseShellExecute = True

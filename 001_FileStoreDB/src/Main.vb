@@ -20,7 +20,7 @@ Public Class Main
 
     Public Shared threadCount As Integer = 0
     Private ds As New System.Data.DataSet("ds")
-    Private WithEvents XPButtonColumn As New DataGridXPButtonColumn
+    Private WithEvents removeButtonColumn As New DataGridXPButtonColumn
     Private WithEvents OpenButtonColumn As New DataGridXPButtonColumn
     Private WithEvents statusLabel As New DataGridLabelColumn
     Private WithEvents deleteButtonColumn As New DataGridXPButtonColumn
@@ -301,12 +301,12 @@ Public Class Main
             thisColumn = thisColumn + 1
             If selectedFilesTable.Columns(thisColumn).ColumnMapping = MappingType.Hidden Then
             Else
-                XPButtonColumn.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
-                XPButtonColumn.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
-                XPButtonColumn.Width = 50
-                XPButtonColumn.NullText = String.Empty
-                XPButtonColumn.PerpetualText = "Remove"
-                myGridTableStyle.GridColumnStyles.Add(XPButtonColumn)
+                removeButtonColumn.MappingName = selectedFilesTable.Columns(thisColumn).ColumnName
+                removeButtonColumn.HeaderText = selectedFilesTable.Columns(thisColumn).ColumnName
+                removeButtonColumn.Width = 50
+                removeButtonColumn.NullText = String.Empty
+                removeButtonColumn.PerpetualText = "Remove"
+                myGridTableStyle.GridColumnStyles.Add(removeButtonColumn)
             End If
 
             'Delete Original Files Yes/No
@@ -445,7 +445,7 @@ Public Class Main
         End Try
     End Sub
 
-    Private Sub XPButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles XPButtonColumn.Click
+    Private Sub removeButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles removeButtonColumn.Click
         Try
             ' The row was added and never accepted, so Delete removes it from Rows entirely and
             ' the upload loop never meets it. The grid's current row is the one clicked, in the

@@ -138,8 +138,8 @@ Public Class PropertiesWindow
     End Sub
 
     Private Sub BuyFSDBButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BuyFSDBButton.Click
-        Dim openBurl As New BuyURL
-        openBurl.OpenBuyUrl()
+        Dim buyLink As New BuyURL
+        buyLink.OpenBuyUrl()
     End Sub
 
     Private Sub saveKeyButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles saveKeyButton.Click
