@@ -582,8 +582,8 @@ Public Class Main
             pb.Show()
             pb.Refresh()
             Dim tp As New ThreadProc
-            tp.Form1 = Me
-            tp.Form2 = pb
+            tp.OwnerForm = Me
+            tp.ProgressWindow = pb
             tp.threadStarter()
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
@@ -1080,8 +1080,8 @@ Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Form1 and Form2 must be set before threadStarter is called; Upload uses both without
-    ''' checking them.
+    ''' OwnerForm and ProgressWindow must be set before threadStarter is called; Upload uses both
+    ''' without checking them.
     ''' </summary>
     Public Class ThreadProc
 
@@ -1089,7 +1089,7 @@ Public Class Main
         Private progress As ProgressBarWindow
         Public Shared StopUploadRequested As Boolean = False
 
-        Property Form1() As Main
+        Property OwnerForm() As Main
             Set(ByVal Value As Main)
                 MainForm = Value
             End Set
@@ -1098,7 +1098,7 @@ Public Class Main
             End Get
         End Property
 
-        Property Form2() As ProgressBarWindow
+        Property ProgressWindow() As ProgressBarWindow
             Set(ByVal Value As ProgressBarWindow)
                 progress = Value
             End Set
