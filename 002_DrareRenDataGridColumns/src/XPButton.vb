@@ -19,10 +19,7 @@ Public Class XPButton
     Public PreProcessKey As Integer = 0
 
     Private HasThemeBorder As Boolean = False
-    ''' <summary>
-    ''' 0 is DialogResult.None.
-    ''' </summary>
-    Private _dr As DialogResult = 0
+    Private _dr As DialogResult = DialogResult.None
     Private state As States = States.Normal
 
     Private _Image As Image = Nothing
@@ -399,9 +396,8 @@ Public Class XPButton
             state = States.Normal
             Invalidate()
         End If
-        ' DialogResult.None is 0, so a button with no result leaves the form's DialogResult
-        ' untouched.
-        If _dr Then
+        ' A button with no result leaves the form's DialogResult untouched.
+        If _dr <> DialogResult.None Then
             Dim frm As Form = FindForm()
             frm.DialogResult = _dr
         End If

@@ -279,8 +279,8 @@ Public Class frmDG
                         If Not DGCaptionFont Is Nothing Then .CaptionFont = DGCaptionFont
                         If Not DGCaptionForeColor.Equals(Color.Empty) Then .CaptionForeColor = DGCaptionForeColor
 
-                        If DGBorderStyle <> 0 Then .BorderStyle = DGBorderStyle
-                        If DGGridLineStyle <> 0 Then .GridLineStyle = DGGridLineStyle
+                        If DGBorderStyle <> BorderStyle.None Then .BorderStyle = DGBorderStyle
+                        If DGGridLineStyle <> DataGridLineStyle.None Then .GridLineStyle = DGGridLineStyle
                         If Not DGHeaderFont Is Nothing Then .HeaderFont = DGHeaderFont
                         If Not DGFont Is Nothing Then .Font = DGFont
                         If Not DGSelectionBackColor.Equals(Color.Empty) Then .SelectionBackColor = DGSelectionBackColor
