@@ -12,7 +12,7 @@ Public Class TextEdit
     Protected Overrides Function ProcessKeyMessage(ByRef m As System.Windows.Forms.Message) As Boolean
         ' WParam is the virtual-key code for key down/up messages, the character code for
         ' character messages.
-        PreProcessKey = CType(m.WParam, System.IntPtr).ToInt32
+        PreProcessKey = m.WParam.ToInt32
         Return MyBase.ProcessKeyMessage(m)
     End Function
 

@@ -163,16 +163,16 @@ Public Class frmFind
             ' into the Replace All slot (39 + 27 + 7 = 73), and the height becomes 73 + 27 + 7 =
             ' 107 client pixels plus caption and borders.
             If Me.Text = "Find" Then
-                Me.Height = CInt(btnReplaceAll.Top + btnReplaceAll.Height + 7 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2)
+                Me.Height = btnReplaceAll.Top + btnReplaceAll.Height + 7 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2
                 Label2.Visible = False
                 cbxReplace.Visible = False
                 btnReplace.Image = img.StringImage(img.ReplGif)
                 btnReplaceAll.Visible = False
-                btnClose.Top = CInt(btnReplace.Top + btnReplace.Height + 7)
+                btnClose.Top = btnReplace.Top + btnReplace.Height + 7
             Else
                 ' With the designer positions this gives 107 + 27 + 7 = 141, the designer's client
                 ' height, plus caption and borders.
-                Me.Height = CInt(btnClose.Top + btnClose.Height + 7 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2)
+                Me.Height = btnClose.Top + btnClose.Height + 7 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2
             End If
         Catch ex As Exception
         End Try
@@ -190,13 +190,13 @@ Public Class frmFind
                 Me.Text = "Replace"
                 ' btnClose.Top is still 73 from the find layout, so 73 + 34 * 2 = 141 matches the
                 ' full replace layout.
-                Me.Height = CInt(btnClose.Top + (btnClose.Height + 7) * 2 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2)
+                Me.Height = btnClose.Top + (btnClose.Height + 7) * 2 + SystemInformation.CaptionHeight + SystemInformation.Border3DSize.Height * 2
                 Label2.Visible = True
                 btnReplace.Image = Nothing
                 cbxReplace.Visible = True
                 btnReplaceAll.Visible = True
-                btnReplaceAll.Top = CInt(btnReplace.Top + btnReplace.Height + 7)
-                btnClose.Top = CInt(btnReplace.Top + (btnReplace.Height + 7) * 2)
+                btnReplaceAll.Top = btnReplace.Top + btnReplace.Height + 7
+                btnClose.Top = btnReplace.Top + (btnReplace.Height + 7) * 2
             Else
                 mFindMode = 1
                 ' When the text changes, only the previous term goes into the history; the current
