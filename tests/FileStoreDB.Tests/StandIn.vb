@@ -17,7 +17,7 @@ Public Class StandIn
             root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
         Loop
         Dim script As String = Path.Combine(root, "stubs", "sqlserver.py")
-        Dim schema As String = Path.Combine(root, "001_FileStoreDB", "src", "FileStore.sql")
+        Dim schema As String = Path.Combine(root, "FileStoreDB", "src", "FileStore.sql")
         Python(String.Format("""{0}"" --create ""{1}"" ""{2}""", script, Path.Combine(Application.StartupPath, "FileStore_Data.MDF"), schema)).WaitForExit()
         Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         listener.Start()
