@@ -448,19 +448,25 @@ Public Class Main
     Private Sub removeButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles removeButtonColumn.Click
         Try
             ' The row was added and never accepted, so Delete removes it from Rows entirely and
-            ' the upload loop never meets it. The grid's current row is the one clicked, in the
-            ' grid's own order, which a click on a column header changes.
-            CType(resultsGrid.BindingContext(ds, "selectedFilesTable").Current, DataRowView).Row.Delete()
+            ' the upload loop never meets it.
+            clickedRow(resultsGrid).Delete()
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical)
         Finally
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The row whose button was clicked: the grid's current row, in the grid's own order, which a
+    ''' click on a column header changes.
+    ''' </summary>
+    Private Function clickedRow(ByVal grid As DataGrid) As DataRow
+        Return CType(grid.BindingContext(grid.DataSource, grid.DataMember).Current, DataRowView).Row
+    End Function
+
     Private Sub OpenButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles OpenButtonColumn.Click
         Try
-            ' The row clicked, in the grid's own order (a sort by a column header changes it).
-            Dim thisRow As DataRow = CType(foundResultsGrid.BindingContext(ds, "foundFilesTable").Current, DataRowView).Row
+            Dim thisRow As DataRow = clickedRow(foundResultsGrid)
             Dim recordNumber As Integer = thisRow.Item("RecordNumber")
             Dim myOpenSaveDialogBox As New OpenSaveDialogBox()
             ' The dialog's result picks the action. Yes (Open) opens the document from a temp copy
@@ -913,8 +919,7 @@ Public Class Main
     Private Sub deleteButtonColumn_Click(ByVal sender As DrareRen.DataGridColumns.DataGridXPButtonColumn, ByVal ColumnMappingName As String, ByVal ColumnValueAtRow As String) Handles deleteButtonColumn.Click
         Try
             Dim rowIsDeleted As Integer = 0
-            ' The row clicked, in the grid's own order (a sort by a column header changes it).
-            Dim thisRow As DataRow = CType(foundResultsGrid.BindingContext(ds, "foundFilesTable").Current, DataRowView).Row
+            Dim thisRow As DataRow = clickedRow(foundResultsGrid)
             Dim recordNumber As Integer = thisRow.Item("RecordNumber")
             If MessageBox.Show("Deleting this file will delete it from the Database. Continue?", "FileStoreDB", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 rowIsDeleted = deleteDocument(recordNumber)
