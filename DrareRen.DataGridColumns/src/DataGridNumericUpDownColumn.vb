@@ -344,13 +344,11 @@ Public Class DataGridNumericUpDownColumn
             .Height = NumericUpDown.Height
             .Visible = True
         End With
-        Do
-            While NewLineIndex <> -1
-                NewLineIndex = ValueText.Text.IndexOf(vbCrLf, NewLineIndex + 1)
-                NewLines += 1
-            End While
-            Return Me.DataGridTableStyle.DataGrid.Font.Height * NewLines + YMargin
-        Loop
+        While NewLineIndex <> -1
+            NewLineIndex = ValueText.Text.IndexOf(vbCrLf, NewLineIndex + 1)
+            NewLines += 1
+        End While
+        Return Me.DataGridTableStyle.DataGrid.Font.Height * NewLines + YMargin
     End Function
 
     Protected Overrides Function GetPreferredSize(ByVal g As Graphics, ByVal Value As Object) As Size
