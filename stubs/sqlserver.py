@@ -797,14 +797,15 @@ def main():
     state = Server(args.data, host, args.instance)
     TdsHandler.server_state = UdpBrowser.server_state = state
     UdpBrowser.tcp_port = args.port
+    addresses = host_addresses(host)
     servers = []
-    for address in host_addresses(host):
+    for address in addresses:
         servers.append(ThreadingTcp((address, args.port), TdsHandler))
         servers.append(socketserver.ThreadingUDPServer((address, 1434), UdpBrowser))
     for server in servers:
         threading.Thread(target=server.serve_forever, daemon=True).start()
     print("serving %s\\%s on %s, TCP port %d, data in %s" % (
-        host, args.instance, ", ".join(host_addresses(host)), args.port, args.data), flush=True)
+        host, args.instance, ", ".join(addresses), args.port, args.data), flush=True)
     try:
         threading.Event().wait()
     except KeyboardInterrupt:
